@@ -672,15 +672,6 @@ Partial Public Module globalData
         ' dictionary used by generic validator class
         Private namedRangesALL_ As Dictionary(Of String, List(Of String))
 
-        ' corp sme complete maps
-        Private smeMapCountry_ As Dictionary(Of String, String)
-        Private smeMapAmoMethod_ As Dictionary(Of String, String)
-        Private smeMapPayFrequ_ As Dictionary(Of String, String)
-        Private smeMapCltType_ As Dictionary(Of String, String)
-        Private smeMapCltLoc_ As Dictionary(Of String, String)
-        Private smeMapBankIR_ As Dictionary(Of String, String)
-        Private smeMapLoanIntBas As Dictionary(Of String, String)
-
         Private mapRatingToIndex_ As Dictionary(Of String, Integer)
 
     End Class
