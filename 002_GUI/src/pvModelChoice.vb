@@ -25,7 +25,7 @@ Public Class pvModelChoice
     Sub New()
         InitializeComponent()
         m_baseDir = rootXlFolder
-        m_modelChoiceMap.Add(PcmTypes.pvModels.standardPcm, "Standard PCM")
+        m_modelChoiceMap.Add(PcmTypes.pvModels.STANDARD, "Standard PCM")
         runCancelled_ = False
         dealName_ = ""
         ' Excel starts hidden and is shown only after a model has been initialised.
@@ -178,7 +178,7 @@ Public Class pvModelChoice
             If Not m_xlApp Is Nothing Then
                 m_xlApp.Visible = False
                 Select Case m_modelChoice
-                    Case PcmTypes.pvModels.standardPcm, PcmTypes.pvModels.allInOne
+                    Case PcmTypes.pvModels.STANDARD, PcmTypes.pvModels.PF
                         m_pvApp = New pvApp(m_modelChoice, m_xlApp, m_baseDir, modelFileDir, AddressOf IncrementProgress)
                     Case Else
                         ShowMessage("Not implemented", MessageBoxButtons.OKCancel)

@@ -483,7 +483,7 @@ Partial Public Class ChartReportGenerator
             ' The picture runs from three rows above and one column left of
             ' CFI_DelinquencyMultiplesStart through SimSummaryLastCell. Failures in this method
             ' are swallowed by the empty Catch, and secNo is then not advanced.
-            simSummWks.Range(simSummWks.Range("CFI_DelinquencyMultiplesStart").get_Offset(-3, -1), simSummWks.Range("SimSummaryLastCell").get_Offset(0, 0)).CopyPicture(Excel.XlPictureAppearance.xlPrinter, Excel.XlCopyPictureFormat.xlPicture)
+            simSummWks.Range(simSummWks.Range("CFI_DelinquencyMultiplesStart").Offset(-3, -1), simSummWks.Range("SimSummaryLastCell").Offset(0, 0)).CopyPicture(Excel.XlPictureAppearance.xlPrinter, Excel.XlCopyPictureFormat.xlPicture)
             Dim range As Microsoft.Office.Interop.Word.Range = doc.Sections(secNo).Range()
             doc.Sections(secNo).PageSetup.Orientation = Microsoft.Office.Interop.Word.WdOrientation.wdOrientLandscape ' set to landscape for new section
             doc.Sections(secNo).PageSetup.LeftMargin = wrd.CentimetersToPoints(1.0)
@@ -493,7 +493,7 @@ Partial Public Class ChartReportGenerator
             wrd.Selection.TypeParagraph()
 
             'creating selection of the portfolio property and the portfolio by obligor table
-            CorpSMEStats.Range(CorpSMEStats.Range("OutStatSMEPtflBucketsFloatingStart").get_Offset(-2, 0), CorpSMEStats.Range("OutStatSMEPtflBucketsFixedEnd").get_Offset(0, 0)).CopyPicture(Excel.XlPictureAppearance.xlPrinter, Excel.XlCopyPictureFormat.xlPicture)
+            CorpSMEStats.Range(CorpSMEStats.Range("OutStatSMEPtflBucketsFloatingStart").Offset(-2, 0), CorpSMEStats.Range("OutStatSMEPtflBucketsFixedEnd").Offset(0, 0)).CopyPicture(Excel.XlPictureAppearance.xlPrinter, Excel.XlCopyPictureFormat.xlPicture)
             wrd.Selection.Paste()
             ' Item(2) counts inline shapes across the whole section, so it relies on the summary
             ' picture pasted above being the section's first inline shape and this one its second.
@@ -521,9 +521,9 @@ Partial Public Class ChartReportGenerator
     Private Sub getPortStatEntries(ByRef portSht As Excel.Worksheet, ByRef simSumWks As Excel.Worksheet, ByRef tableElements As List(Of Object))
         ' Each range starts three rows above its start cell to take in the headings and stops one
         ' column left of its end cell.
-        tableElements.Add(simSumWks.Range(simSumWks.Range("Notes_RatingStart").get_Offset(-3, 0), simSumWks.Range("Notes_RatingEnd").get_Offset(0, -1)))
-        tableElements.Add(simSumWks.Range(simSumWks.Range("Foreclosed_Ratings_Start").get_Offset(-3, 0), simSumWks.Range("Foreclosed_Ratings_End").get_Offset(0, -1)))
-        tableElements.Add(portSht.Range(portSht.Range("OutStatALLPtflPropsStart").get_Offset(-1, 0), portSht.Range("OutStatALLPtflPropsEnd").get_Offset(0, -1)))
+        tableElements.Add(simSumWks.Range(simSumWks.Range("Notes_RatingStart").Offset(-3, 0), simSumWks.Range("Notes_RatingEnd").Offset(0, -1)))
+        tableElements.Add(simSumWks.Range(simSumWks.Range("Foreclosed_Ratings_Start").Offset(-3, 0), simSumWks.Range("Foreclosed_Ratings_End").Offset(0, -1)))
+        tableElements.Add(portSht.Range(portSht.Range("OutStatALLPtflPropsStart").Offset(-1, 0), portSht.Range("OutStatALLPtflPropsEnd").Offset(0, -1)))
         For Each chrt As Excel.ChartObject In portSht.ChartObjects()
             If String.Compare(chrt.Chart.ChartTitle.Text, "Country ", True) = 0 Then
                 tableElements.Add(chrt)
@@ -543,13 +543,13 @@ Partial Public Class ChartReportGenerator
     ''' Parameters" must all be in shts, or a KeyNotFoundException is raised.
     ''' </summary>
     Private Sub getCLOTableEntries(ByRef shts As Dictionary(Of String, Excel.Worksheet), ByRef simSumWks As Excel.Worksheet, ByRef tableElements As List(Of Object))
-        tableElements.Add(simSumWks.Range(simSumWks.Range("Notes_RatingStart").get_Offset(-3, 0), simSumWks.Range("Notes_RatingEnd").get_Offset(0, -1)))
+        tableElements.Add(simSumWks.Range(simSumWks.Range("Notes_RatingStart").Offset(-3, 0), simSumWks.Range("Notes_RatingEnd").Offset(0, -1)))
         Dim CorpStats = shts("Corp Stats")
-        tableElements.Add(CorpStats.Range(CorpStats.Range("OutStatCorpPtflPropsStart").get_Offset(-1, 0), CorpStats.Range("OutStatCorpPtflPropsEnd").get_Offset(0, -1)))
+        tableElements.Add(CorpStats.Range(CorpStats.Range("OutStatCorpPtflPropsStart").Offset(-1, 0), CorpStats.Range("OutStatCorpPtflPropsEnd").Offset(0, -1)))
         Dim tempwks = shts("Simulation Parameters")
         tableElements.Add(tempwks.Range(tempwks.Range("SimParamLoadSimParamsStart"), tempwks.Range("SimParamLoadSimParamsEnd")))
         tempwks = shts("Corporate Parameters")
-        tableElements.Add(tempwks.Range(tempwks.Range("OCURatingStressCorp").get_Offset(-1, -1), tempwks.Range("OCUAggNtlThresholdSME")))
+        tableElements.Add(tempwks.Range(tempwks.Range("OCURatingStressCorp").Offset(-1, -1), tempwks.Range("OCUAggNtlThresholdSME")))
         tempwks = shts("Corp Stats")
         For Each chrt As Excel.ChartObject In tempwks.ChartObjects
             If String.Compare(chrt.Chart.ChartTitle.Text, "Country ", True) = 0 Then
@@ -571,14 +571,14 @@ Partial Public Class ChartReportGenerator
     ''' "ABS Stats", "Simulation Parameters" and "ABS Parameters" must all be keys in shts.
     ''' </summary>
     Private Sub getABSTableEntries(ByRef shts As Dictionary(Of String, Excel.Worksheet), ByRef simSumWks As Excel.Worksheet, ByRef tableElements As List(Of Object))
-        tableElements.Add(simSumWks.Range(simSumWks.Range("Notes_RatingStart").get_Offset(-3, 0), simSumWks.Range("Notes_RatingEnd").get_Offset(0, -1)))
+        tableElements.Add(simSumWks.Range(simSumWks.Range("Notes_RatingStart").Offset(-3, 0), simSumWks.Range("Notes_RatingEnd").Offset(0, -1)))
         Dim tempwks = shts("ABS Stats")
-        tableElements.Add(tempwks.Range(tempwks.Range("OutStatABSPtflPropsStart").get_Offset(-1, 0), tempwks.Range("OutStatABSPtflPropsEnd").get_Offset(0, -1)))
+        tableElements.Add(tempwks.Range(tempwks.Range("OutStatABSPtflPropsStart").Offset(-1, 0), tempwks.Range("OutStatABSPtflPropsEnd").Offset(0, -1)))
 
         tempwks = shts("Simulation Parameters")
         tableElements.Add(tempwks.Range(tempwks.Range("SimParamLoadSimParamsStart"), tempwks.Range("SimParamLoadSimParamsEnd")))
         tempwks = shts("ABS Parameters")
-        tableElements.Add(tempwks.Range(tempwks.Range("OCURatingStressABS").get_Offset(-1, -1), tempwks.Range("OCUAggNtlThresholdABS")))
+        tableElements.Add(tempwks.Range(tempwks.Range("OCURatingStressABS").Offset(-1, -1), tempwks.Range("OCUAggNtlThresholdABS")))
         tempwks = shts("ABS Stats")
         For Each chrt As Excel.ChartObject In tempwks.ChartObjects
             If String.Compare(chrt.Chart.ChartTitle.Text, "Country ", True) = 0 Then
@@ -601,14 +601,14 @@ Partial Public Class ChartReportGenerator
     ''' shts. The SME stats sheet supplies both its table and its charts.
     ''' </summary>
     Private Sub getSMETableEntries(ByRef shts As Dictionary(Of String, Excel.Worksheet), ByRef simSumWks As Excel.Worksheet, ByRef tableElements As List(Of Object))
-        tableElements.Add(simSumWks.Range(simSumWks.Range("Notes_RatingStart").get_Offset(-3, 0), simSumWks.Range("Notes_RatingEnd").get_Offset(0, -1)))
-        tableElements.Add(simSumWks.Range(simSumWks.Range("Foreclosed_Ratings_Start").get_Offset(-3, 0), simSumWks.Range("Foreclosed_Ratings_End").get_Offset(0, -1)))
+        tableElements.Add(simSumWks.Range(simSumWks.Range("Notes_RatingStart").Offset(-3, 0), simSumWks.Range("Notes_RatingEnd").Offset(0, -1)))
+        tableElements.Add(simSumWks.Range(simSumWks.Range("Foreclosed_Ratings_Start").Offset(-3, 0), simSumWks.Range("Foreclosed_Ratings_End").Offset(0, -1)))
         Dim tempwks = shts("Simulation Parameters")
         tableElements.Add(tempwks.Range(tempwks.Range("SimParamLoadSimParamsStart"), tempwks.Range("SimParamLoadSimParamsEnd")))
         tempwks = shts("Corporate Parameters")
-        tableElements.Add(tempwks.Range(tempwks.Range("OCURatingStressCorp").get_Offset(-1, -1), tempwks.Range("OCUAggNtlThresholdSME")))
+        tableElements.Add(tempwks.Range(tempwks.Range("OCURatingStressCorp").Offset(-1, -1), tempwks.Range("OCUAggNtlThresholdSME")))
         tempwks = shts("Corp SME Stats")
-        tableElements.Add(tempwks.Range(tempwks.Range("OutStatSMEPtflPropsStart").get_Offset(-1, 0), tempwks.Range("OutStatSMEPtflPropsEnd").get_Offset(0, -1)))
+        tableElements.Add(tempwks.Range(tempwks.Range("OutStatSMEPtflPropsStart").Offset(-1, 0), tempwks.Range("OutStatSMEPtflPropsEnd").Offset(0, -1)))
         For Each chrt As Excel.ChartObject In tempwks.ChartObjects
             If String.Compare(chrt.Chart.ChartTitle.Text, "Industry ", True) = 0 Then
                 tableElements.Add(chrt)
@@ -630,15 +630,15 @@ Partial Public Class ChartReportGenerator
     ''' come from the PF Stats sheet.
     ''' </summary>
     Private Sub getPFTableEntries(ByRef shts As Dictionary(Of String, Excel.Worksheet), ByRef simSumWks As Excel.Worksheet, ByRef tableElements As List(Of Object))
-        tableElements.Add(simSumWks.Range(simSumWks.Range("Notes_RatingStart").get_Offset(-3, 0), simSumWks.Range("Notes_RatingEnd").get_Offset(0, -1)))
-        tableElements.Add(simSumWks.Range(simSumWks.Range("Foreclosed_Ratings_Start").get_Offset(-3, 0), simSumWks.Range("Foreclosed_Ratings_End").get_Offset(0, -1)))
+        tableElements.Add(simSumWks.Range(simSumWks.Range("Notes_RatingStart").Offset(-3, 0), simSumWks.Range("Notes_RatingEnd").Offset(0, -1)))
+        tableElements.Add(simSumWks.Range(simSumWks.Range("Foreclosed_Ratings_Start").Offset(-3, 0), simSumWks.Range("Foreclosed_Ratings_End").Offset(0, -1)))
 
         Dim tempwks = shts("Simulation Parameters")
         tableElements.Add(tempwks.Range(tempwks.Range("SimParamLoadSimParamsStart"), tempwks.Range("SimParamLoadSimParamsEnd")))
         tempwks = shts("PF Parameters")
-        tableElements.Add(tempwks.Range(tempwks.Range("OCURatingStressPF").get_Offset(-1, -1), tempwks.Range("OCUAggNtlThresholdPF")))
+        tableElements.Add(tempwks.Range(tempwks.Range("OCURatingStressPF").Offset(-1, -1), tempwks.Range("OCUAggNtlThresholdPF")))
         tempwks = shts("PF Stats")
-        tableElements.Add(tempwks.Range(tempwks.Range("OutStatPFPtflPropsStart").get_Offset(-1, 0), tempwks.Range("OutStatPFPtflPropsEnd").get_Offset(0, -1)))
+        tableElements.Add(tempwks.Range(tempwks.Range("OutStatPFPtflPropsStart").Offset(-1, 0), tempwks.Range("OutStatPFPtflPropsEnd").Offset(0, -1)))
         For Each chrt As Excel.ChartObject In tempwks.ChartObjects
             If String.Compare(chrt.Chart.ChartTitle.Text, "Country ", True) = 0 Then
                 tableElements.Add(chrt)

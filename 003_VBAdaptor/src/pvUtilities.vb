@@ -150,8 +150,8 @@ Public Module pvUtilities
   ''' <param name="_numCols"></param>
   ''' <returns></returns>
   ''' <remarks></remarks>
-  Private Function GetData(ByRef _wksh As Microsoft.Office.Interop.Excel.Worksheet, ByRef _startCell As Microsoft.Office.Interop.Excel.Range, _
-                           ByVal _numRows As Integer, ByVal _numCols As Integer, ByVal _fixedSize As Boolean) As Object(,)
+  Public Function GetData(ByRef _wksh As Microsoft.Office.Interop.Excel.Worksheet, ByRef _startCell As Microsoft.Office.Interop.Excel.Range, _
+                           ByVal _numRows As Integer, ByVal _numCols As Integer, Optional ByVal _fixedSize As Boolean = True) As Object(,)
     Dim endCell As Microsoft.Office.Interop.Excel.Range = Nothing
     Dim rngValues(,) As Object = Nothing
     Dim wksh As Microsoft.Office.Interop.Excel.Worksheet = Nothing
@@ -256,7 +256,7 @@ Public Module pvUtilities
   Public Function GetData(Of T)(ByRef _wksh As Microsoft.Office.Interop.Excel.Worksheet, _
                                 ByRef _startCell As Microsoft.Office.Interop.Excel.Range, _
                                 ByVal _numRows As Integer, ByVal _numCols As Integer, _
-                                ByVal _fixedSize As Boolean, _
+                                Optional ByVal _fixedSize As Boolean = True, _
                                 Optional ByVal _emptyValue As Object = Nothing) As T(,)
     Dim resizedData(,) As T = Nothing
     Try
@@ -1075,7 +1075,7 @@ Public Module pvUtilities
     End Property
     Private _hwnd As IntPtr
   End Class
-  Public Function CombinePaths(ByVal _paths() As String) As String
+  Public Function CombinePaths(ByVal ParamArray _paths() As String) As String
     Dim resultPath As String = ""
     If Not (_paths Is Nothing) Then
       ' FindIndex returns -1 when every entry is empty, and Max turns that into the lower bound,

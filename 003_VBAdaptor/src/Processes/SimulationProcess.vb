@@ -42,7 +42,7 @@ Namespace Processes
 #End Region
 
         ''' <summary>
-        ''' Sheets are bound only when the model choice is PF or ModelsSelected. For any other
+        ''' Sheets are bound only when the model choice is PF or STANDARD. For any other
         ''' choice Initialise is never called, wrappers_ stays empty and every bulk operation below
         ''' does nothing.
         ''' </summary>
@@ -76,7 +76,7 @@ Namespace Processes
                 xmlUtils.UnserialiseMe(pcmIODataXMLStatic_, staticDataPFXML)
                 Initialise()
             Else
-                If (SimPara.Instance().ModelChoice = pvModels.ModelsSelected) Then
+                If (SimPara.Instance().ModelChoice = pvModels.STANDARD) Then
                     Dim staticDataXML As String = CombinePaths(New String() {dllPath_, "..", "staticdata\XML", "StaticData.xml"})
                     xmlUtils.UnserialiseMe(pcmIODataXMLStatic_, staticDataXML)
                     Initialise()

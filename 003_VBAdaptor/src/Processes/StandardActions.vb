@@ -313,7 +313,7 @@ Namespace Processes
                                 ' BadCells hold row and column offsets from the report's first
                                 ' cell, with Offset(0,0) being that first cell. For example,
                                 ' FirstCellName "B5" with Row 2 and Col 1 selects C7.
-                                Dim rngTarget As Excel.Range = wsh(errorReport.FirstCellName).Offset(errorReport.BadCells(0).Row, errorReport.BadCells(0).Col)
+                                Dim rngTarget As Excel.Range = wsh.Range(errorReport.FirstCellName).Offset(errorReport.BadCells(0).Row, errorReport.BadCells(0).Col)
 
                                 ' Protection is lifted only for activating and selecting, and it
                                 ' is restored straight after.
@@ -402,7 +402,7 @@ Namespace Processes
                             If errorReport.BadCells.Count > 0 Then
 
                                 wsh = CType(gui_.Worksheets.Item(errorReport.SheetName), Excel.Worksheet)
-                                Dim rngTarget As Excel.Range = wsh(errorReport.FirstCellName).Offset(errorReport.BadCells(0).Row, errorReport.BadCells(0).Col)
+                                Dim rngTarget As Excel.Range = wsh.Range(errorReport.FirstCellName).Offset(errorReport.BadCells(0).Row, errorReport.BadCells(0).Col)
 
                                 pvUtilities.ProtectSheet(wsh, "SHEET_PASSWORD", False)
                                 wsh.Activate()
@@ -1015,7 +1015,7 @@ Namespace Processes
                     ' and it is overwritten on each batch. Every processed file appends its risk
                     ' measures to it.
                     Using resultStream As New IO.StreamWriter(resultFile, False)
-                        For Each pcmFile In filenamesToLoad_
+                        For Each pcmFile As String In filenamesToLoad_
 
                             ' In the batch loop the extension must be exactly ".xml" or ".pcm",
                             ' case-sensitive. Any other file is skipped silently.

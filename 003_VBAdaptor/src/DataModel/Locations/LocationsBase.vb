@@ -2,10 +2,18 @@ Imports System.Runtime.InteropServices
 Imports VBAdaptor.PcmTypes
 Namespace DataModel.Locations
     ''' <summary>
+    ''' A sheet's data entry areas, looked up by start cell name.
+    ''' </summary>
+    Public Interface ILocations
+        Default ReadOnly Property Item(name As String) As CoordinatePair
+    End Interface
+
+    ''' <summary>
     ''' Base for one sheet's named-cell map. Each named cell of SheetName is stored relative to the
     ''' initialised cell, and subclasses build their data entry areas from those stored cells.
     ''' </summary>
     Public MustInherit Class LocationsBase
+        Implements ILocations
         Protected el_ As ExcelLocation
         Protected relativeTo_ As XlCoordinate
         Protected locs_ As Dictionary(Of String, XlCoordinate)
@@ -82,7 +90,7 @@ Namespace DataModel.Locations
         ''' Keyed by the start cell names used in the subclass constructors. An unknown name gives
         ''' Nothing instead of throwing.
         ''' </summary>
-        Default Public ReadOnly Property DataEntryArea(name As String) As CoordinatePair
+        Default Public ReadOnly Property Item(name As String) As CoordinatePair Implements ILocations.Item
             Get
                 Dim cp As CoordinatePair = Nothing
 

@@ -4,7 +4,7 @@ Namespace DataModel.Locations
 #Region "Output locations"
     ''' <summary>
     ''' Simulation Convergence sheet: a mean area and an SD area, framed by out_AAAExpLoss and
-    ''' out_AAAExpLossEnd. DataEntryArea(FirstCellName) gives the mean area.
+    ''' out_AAAExpLossEnd. Item(FirstCellName) gives the mean area.
     ''' </summary>
     Public Class LocationsOutputConvergence
         Inherits LocationsBase

@@ -130,7 +130,7 @@ Namespace DataModel.Locations
             MyBase.New(_el)
             With Me.shiftedLocs_
                 ' Keys are the named cells that head each area. out_number is also FirstCellName,
-                ' so DataEntryArea(FirstCellName) gives the out_number area.
+                ' so Item(FirstCellName) gives the out_number area.
                 .Add("out_AAALoss", New CoordinatePair(Me.AAAlossStart, Me.AAALossEnd))
                 .Add("out_AALoss", New CoordinatePair(Me.AAlossStart, Me.AALossEnd))
                 .Add("out_ALoss", New CoordinatePair(Me.AlossStart, Me.ALossEnd))

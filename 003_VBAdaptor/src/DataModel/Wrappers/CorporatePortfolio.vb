@@ -697,7 +697,7 @@ Public Module CorporatePortfolio
                 ' 8, which is 9 rows. Array.Copy copies in row-major order, and both arrays have
                 ' the same column count, so this keeps the top rows unchanged. thisData must have
                 ' at least that many rows.
-                Dim newData(numRows + thisCoord.TopLeft.Item(coords_.FirstCell).Row, thisData.GetLength(1) - 1) As Object
+                Dim newData(numRows + thisCoord.TopLeft.RelativeTo(coords_.FirstCell).Row, thisData.GetLength(1) - 1) As Object
 
                 ' Trim data so that columns headings are not included
                 Array.Copy(thisData, newData, newData.Length)
@@ -746,7 +746,7 @@ Public Module CorporatePortfolio
 
                 ' take top left corner of asset  and work out left and top offsets
                 Dim idCoord As VBAdaptor.PcmTypes.CoordinatePair = coords_.Item("CorpAssetId")
-                Dim topOffset As Integer = idCoord.TopLeft.Item(coords_.FirstCell).Row
+                Dim topOffset As Integer = idCoord.TopLeft.RelativeTo(coords_.FirstCell).Row
                 ' The read height adds the header rows above the first asset to the data rows
                 ' found.
                 Dim rawData(,) As Object = pvUtilities.GetData(Of Object)(topLeft_.Worksheet, topLeft_.Range, dataNumRows + topOffset, cols, True, Nothing)

@@ -103,57 +103,57 @@ Public Class pvWrapperOutputPortPFStats
                     ' already held. The row offsets 0 to 15 must match the rows read back in
                     ' getPFPtflProperties.
                     If .Notional >= 0 Then
-                        grid(c.TopLeft.row_ + 0, c.TopLeft.col_ + 0) = .Notional
+                        grid(c.TopLeft.Row + 0, c.TopLeft.Col + 0) = .Notional
                         ' The chart generator receives the total notional only when it is
                         ' non-negative.
                         chrtRepoGenerator.setParTotalPF(.Notional)
                     End If
                     If .NumOblg >= 0 Then
-                        grid(c.TopLeft.row_ + 1, c.TopLeft.col_ + 0) = .NumOblg
+                        grid(c.TopLeft.Row + 1, c.TopLeft.Col + 0) = .NumOblg
                     End If
                     If .NumAssets >= 0 Then
-                        grid(c.TopLeft.row_ + 2, c.TopLeft.col_ + 0) = .NumAssets
+                        grid(c.TopLeft.Row + 2, c.TopLeft.Col + 0) = .NumAssets
                     End If
                     If .PtflWARalpha IsNot Nothing Then
                         ' The rating is stored upper-cased, so the value read back in WriteToXML
                         ' is upper-cased too.
-                        grid(c.TopLeft.row_ + 3, c.TopLeft.col_ + 0) = UCase(.PtflWARalpha)
+                        grid(c.TopLeft.Row + 3, c.TopLeft.Col + 0) = UCase(.PtflWARalpha)
                     End If
                     If .PftlWARnum >= 0 Then
-                        grid(c.TopLeft.row_ + 4, c.TopLeft.col_ + 0) = .PftlWARnum
+                        grid(c.TopLeft.Row + 4, c.TopLeft.Col + 0) = .PftlWARnum
                     End If
                     If .WAL >= 0 Then
-                        grid(c.TopLeft.row_ + 5, c.TopLeft.col_ + 0) = .WAL
+                        grid(c.TopLeft.Row + 5, c.TopLeft.Col + 0) = .WAL
                     End If
                     If .MaxLife >= 0 Then
-                        grid(c.TopLeft.row_ + 6, c.TopLeft.col_ + 0) = .MaxLife
+                        grid(c.TopLeft.Row + 6, c.TopLeft.Col + 0) = .MaxLife
                     End If
                     If .PCL >= 0 Then
-                        grid(c.TopLeft.row_ + 7, c.TopLeft.col_ + 0) = .PCL
+                        grid(c.TopLeft.Row + 7, c.TopLeft.Col + 0) = .PCL
                     End If
                     If .WAM >= 0 Then
-                        grid(c.TopLeft.row_ + 8, c.TopLeft.col_ + 0) = .WAM
+                        grid(c.TopLeft.Row + 8, c.TopLeft.Col + 0) = .WAM
                     End If
                     If .WAOneYrPD >= 0 Then
-                        grid(c.TopLeft.row_ + 9, c.TopLeft.col_ + 0) = .WAOneYrPD
+                        grid(c.TopLeft.Row + 9, c.TopLeft.Col + 0) = .WAOneYrPD
                     End If
                     If .AmortNotional >= 0 Then
-                        grid(c.TopLeft.row_ + 10, c.TopLeft.col_ + 0) = .AmortNotional
+                        grid(c.TopLeft.Row + 10, c.TopLeft.Col + 0) = .AmortNotional
                     End If
                     If .LargstOblgNotionalPrct >= 0 Then
-                        grid(c.TopLeft.row_ + 11, c.TopLeft.col_ + 0) = .LargstOblgNotionalPrct
+                        grid(c.TopLeft.Row + 11, c.TopLeft.Col + 0) = .LargstOblgNotionalPrct
                     End If
                     If .Largst10OblgNotionalPrct >= 0 Then
-                        grid(c.TopLeft.row_ + 12, c.TopLeft.col_ + 0) = .Largst10OblgNotionalPrct
+                        grid(c.TopLeft.Row + 12, c.TopLeft.Col + 0) = .Largst10OblgNotionalPrct
                     End If
                     If .LargstIndustByOblg IsNot Nothing Then
-                        grid(c.TopLeft.row_ + 13, c.TopLeft.col_ + 0) = .LargstIndustByOblg
+                        grid(c.TopLeft.Row + 13, c.TopLeft.Col + 0) = .LargstIndustByOblg
                     End If
                     If .OcuOblg >= 0 Then
-                        grid(c.TopLeft.row_ + 14, c.TopLeft.col_ + 0) = .OcuOblg
+                        grid(c.TopLeft.Row + 14, c.TopLeft.Col + 0) = .OcuOblg
                     End If
                     If .Foreclosed >= 0 Then
-                        grid(c.TopLeft.row_ + 15, c.TopLeft.col_ + 0) = .Foreclosed
+                        grid(c.TopLeft.Row + 15, c.TopLeft.Col + 0) = .Foreclosed
                     End If
 
                 End With
@@ -161,7 +161,7 @@ Public Class pvWrapperOutputPortPFStats
                 ' WriteToXML never reads it back.
                 If Not xmlInput.Para Is Nothing Then
                     If Not xmlInput.Para.ModelVersion Is Nothing Then
-                        grid(c.TopLeft.row_ + 16, c.TopLeft.col_ + 0) = xmlInput.Para.ModelVersion.v
+                        grid(c.TopLeft.Row + 16, c.TopLeft.Col + 0) = xmlInput.Para.ModelVersion.v
                     End If
                 End If
 
@@ -194,32 +194,32 @@ Public Class pvWrapperOutputPortPFStats
                 For Each aa As IODataPtflAsst In AsstList
                     If Not aa.Ain.Issuer.IID Is Nothing AndAlso Not aa.Ain.Issuer.IID.v Is Nothing Then
                         c = coords_("OutStatPFIssuerID")
-                        grid(c.TopLeft.row_ + assetCnt, c.TopLeft.col_ + 0) = aa.Ain.Issuer.IID.v
+                        grid(c.TopLeft.Row + assetCnt, c.TopLeft.Col + 0) = aa.Ain.Issuer.IID.v
                     End If
 
                     If Not aa.Ain.AID Is Nothing Then
                         c = coords_("OutStatPFAssetID")
-                        grid(c.TopLeft.row_ + assetCnt, c.TopLeft.col_ + 0) = aa.Ain.AID.v
+                        grid(c.TopLeft.Row + assetCnt, c.TopLeft.Col + 0) = aa.Ain.AID.v
                     End If
 
                     If Not aa.Ain.ParVal Is Nothing Then
                         c = coords_("OutStatPFNotional")
-                        grid(c.TopLeft.row_ + assetCnt, c.TopLeft.col_ + 0) = aa.Ain.ParVal.v
+                        grid(c.TopLeft.Row + assetCnt, c.TopLeft.Col + 0) = aa.Ain.ParVal.v
                     End If
 
                     If Not aa.Ain.Seniority Is Nothing Then
                         c = coords_("OutStatPFSeniority")
-                        grid(c.TopLeft.row_ + assetCnt, c.TopLeft.col_ + 0) = aa.Ain.Seniority.v
+                        grid(c.TopLeft.Row + assetCnt, c.TopLeft.Col + 0) = aa.Ain.Seniority.v
                     End If
 
                     If Not aa.Ain.Issuer.PFLocR Is Nothing Then
                         c = coords_("OutStatPFLocRegion")
-                        grid(c.TopLeft.row_ + assetCnt, c.TopLeft.col_ + 0) = aa.Ain.Issuer.PFLocR.v
+                        grid(c.TopLeft.Row + assetCnt, c.TopLeft.Col + 0) = aa.Ain.Issuer.PFLocR.v
                     End If
 
                     If Not aa.Ain.MatDate Is Nothing Then
                         c = coords_("OutStatPFMaturity")
-                        grid(c.TopLeft.row_ + assetCnt, c.TopLeft.col_ + 0) = aa.Ain.MatDate.v
+                        grid(c.TopLeft.Row + assetCnt, c.TopLeft.Col + 0) = aa.Ain.MatDate.v
                     End If
 
                     If Not aa.AOstr Is Nothing Then
@@ -231,28 +231,28 @@ Public Class pvWrapperOutputPortPFStats
                     If Not aa.Aout Is Nothing Then
 
                         c = coords_("OutStatPFOneYrPD")
-                        grid(c.TopLeft.row_ + assetCnt, c.TopLeft.col_ + 0) = aa.Aout.pd1y
+                        grid(c.TopLeft.Row + assetCnt, c.TopLeft.Col + 0) = aa.Aout.pd1y
 
                         c = coords_("OutStatPFWALPD")
-                        grid(c.TopLeft.row_ + assetCnt, c.TopLeft.col_ + 0) = aa.Aout.pdwal
+                        grid(c.TopLeft.Row + assetCnt, c.TopLeft.Col + 0) = aa.Aout.pdwal
 
                         c = coords_("OutStatPFRatings")
-                        grid(c.TopLeft.row_ + assetCnt, c.TopLeft.col_ + 0) = aa.Aout.ra
+                        grid(c.TopLeft.Row + assetCnt, c.TopLeft.Col + 0) = aa.Aout.ra
 
                         c = coords_("OutStatPFAAARR")
-                        grid(c.TopLeft.row_ + assetCnt, c.TopLeft.col_ + 0) = aa.Aout.rr3a
+                        grid(c.TopLeft.Row + assetCnt, c.TopLeft.Col + 0) = aa.Aout.rr3a
 
                         c = coords_("OutStatPFBaseRR")
-                        grid(c.TopLeft.row_ + assetCnt, c.TopLeft.col_ + 0) = aa.Aout.rrbs
+                        grid(c.TopLeft.Row + assetCnt, c.TopLeft.Col + 0) = aa.Aout.rrbs
 
                         c = coords_("OutStatPFEL")
-                        grid(c.TopLeft.row_ + assetCnt, c.TopLeft.col_ + 0) = aa.Aout.el
+                        grid(c.TopLeft.Row + assetCnt, c.TopLeft.Col + 0) = aa.Aout.el
 
                         c = coords_("OutStatPFWAL")
-                        grid(c.TopLeft.row_ + assetCnt, c.TopLeft.col_ + 0) = aa.Aout.wal
+                        grid(c.TopLeft.Row + assetCnt, c.TopLeft.Col + 0) = aa.Aout.wal
 
                         c = coords_("OutStatPFOCU")
-                        grid(c.TopLeft.row_ + assetCnt, c.TopLeft.col_ + 0) = aa.Aout.ocs
+                        grid(c.TopLeft.Row + assetCnt, c.TopLeft.Col + 0) = aa.Aout.ocs
 
                     End If
                     ' This is incremented for every asset, even when some of its fields were
@@ -279,9 +279,9 @@ Public Class pvWrapperOutputPortPFStats
                             ' countryRngXCnt counts only the rows written, so the chart range
                             ' covers just the non-zero countries.
                             If Not cd Is Nothing AndAlso cd.v > 0 Then
-                                grid(c.TopLeft.row_ + offSet, c.TopLeft.col_ + 0) = cd.s
-                                grid(c.TopLeft.row_ + offSet, c.TopLeft.col_ + 1) = cd.v
-                                grid(c.TopLeft.row_ + offSet, c.TopLeft.col_ + 2) = cd.ss
+                                grid(c.TopLeft.Row + offSet, c.TopLeft.Col + 0) = cd.s
+                                grid(c.TopLeft.Row + offSet, c.TopLeft.Col + 1) = cd.v
+                                grid(c.TopLeft.Row + offSet, c.TopLeft.Col + 2) = cd.ss
                                 offSet += 1
                             End If
                         Next
@@ -296,8 +296,8 @@ Public Class pvWrapperOutputPortPFStats
                     If Not xmlInput.OutPortfolioStats.PtflPF.WALDist Is Nothing Then
                         For Each cd As SISPair In xmlInput.OutPortfolioStats.PtflPF.WALDist
                             If Not cd Is Nothing Then
-                                grid(c.TopLeft.row_ + offSet, c.TopLeft.col_ + 0) = cd.s
-                                grid(c.TopLeft.row_ + offSet, c.TopLeft.col_ + 1) = cd.v
+                                grid(c.TopLeft.Row + offSet, c.TopLeft.Col + 0) = cd.s
+                                grid(c.TopLeft.Row + offSet, c.TopLeft.Col + 1) = cd.v
                                 offSet += 1
                             End If
                         Next
@@ -311,8 +311,8 @@ Public Class pvWrapperOutputPortPFStats
                     If Not xmlInput.OutPortfolioStats.PtflPF.BaseRRDist Is Nothing Then
                         For Each cd As SISPair In xmlInput.OutPortfolioStats.PtflPF.BaseRRDist
                             If Not cd Is Nothing Then
-                                grid(c.TopLeft.row_ + offSet, c.TopLeft.col_ + 0) = cd.s
-                                grid(c.TopLeft.row_ + offSet, c.TopLeft.col_ + 1) = cd.v
+                                grid(c.TopLeft.Row + offSet, c.TopLeft.Col + 0) = cd.s
+                                grid(c.TopLeft.Row + offSet, c.TopLeft.Col + 1) = cd.v
                                 offSet += 1
                             End If
                         Next
@@ -329,8 +329,8 @@ Public Class pvWrapperOutputPortPFStats
                         If Not xmlInput.OutPortfolioStats.PtflPF.RatDist Is Nothing Then
                             For Each cd As SISPair In xmlInput.OutPortfolioStats.PtflPF.RatDist
                                 If Not cd Is Nothing Then
-                                    grid(c.TopLeft.row_ + offSet, c.TopLeft.col_ + 0) = cd.s
-                                    grid(c.TopLeft.row_ + offSet, c.TopLeft.col_ + 1) = cd.v
+                                    grid(c.TopLeft.Row + offSet, c.TopLeft.Col + 0) = cd.s
+                                    grid(c.TopLeft.Row + offSet, c.TopLeft.Col + 1) = cd.v
                                     offSet += 1
                                 End If
                             Next
@@ -344,8 +344,8 @@ Public Class pvWrapperOutputPortPFStats
                         If Not xmlInput.OutPortfolioStats.PtflPF.AmoDist Is Nothing Then
                             For Each cd As SISPair In xmlInput.OutPortfolioStats.PtflPF.AmoDist
                                 If Not cd Is Nothing Then
-                                    grid(c.TopLeft.row_ + offSet, c.TopLeft.col_ + 0) = cd.s
-                                    grid(c.TopLeft.row_ + offSet, c.TopLeft.col_ + 1) = cd.v
+                                    grid(c.TopLeft.Row + offSet, c.TopLeft.Col + 0) = cd.s
+                                    grid(c.TopLeft.Row + offSet, c.TopLeft.Col + 1) = cd.v
                                     ' Every amortisation row is written. The chart count includes
                                     ' only rows with a positive value.
                                     If cd.v > 0.0 Then
@@ -432,7 +432,7 @@ Public Class pvWrapperOutputPortPFStats
         c = coords_("OutStatPFCountryDistStart")
         ' The array has one slot per row of the named range. With rows 10 to 29, arrCnt is 20.
         ' Rows with no string in column 0 leave their slot Nothing.
-        Dim arrCnt As Int32 = c.BottomRight.row_ - c.TopLeft.row_ + 1
+        Dim arrCnt As Int32 = c.BottomRight.row_ - c.TopLeft.Row + 1
         Dim countryDistArray(arrCnt - 1) As SISPair
 
         For i = 0 To arrCnt - 1
@@ -449,7 +449,7 @@ Public Class pvWrapperOutputPortPFStats
 
 
         c = coords_("OutStatPFRatingDistStart")
-        arrCnt = c.BottomRight.row_ - c.TopLeft.row_ + 1
+        arrCnt = c.BottomRight.row_ - c.TopLeft.Row + 1
         Dim ratingDistArray(arrCnt - 1) As SISPair
 
         For i = 0 To arrCnt - 1
@@ -464,7 +464,7 @@ Public Class pvWrapperOutputPortPFStats
 
         ' wal dist
         c = coords_("OutStatPFWALDistStart")
-        arrCnt = c.BottomRight.row_ - c.TopLeft.row_ + 1
+        arrCnt = c.BottomRight.row_ - c.TopLeft.Row + 1
         Dim waldistArray(arrCnt - 1) As SISPair
 
         For i = 0 To arrCnt - 1
@@ -479,7 +479,7 @@ Public Class pvWrapperOutputPortPFStats
 
         ' basedRR dist
         c = coords_("OutStatPFRRDistStart")
-        arrCnt = c.BottomRight.row_ - c.TopLeft.row_ + 1
+        arrCnt = c.BottomRight.row_ - c.TopLeft.Row + 1
         Dim basedistArray(arrCnt - 1) As SISPair
 
         For i = 0 To arrCnt - 1
@@ -494,7 +494,7 @@ Public Class pvWrapperOutputPortPFStats
 
         ' amo dist
         c = coords_("OutStatPFAmoDistStart")
-        arrCnt = c.BottomRight.row_ - c.TopLeft.row_ + 1
+        arrCnt = c.BottomRight.row_ - c.TopLeft.Row + 1
         Dim amodistArray(arrCnt - 1) As SISPair
 
         For i = 0 To arrCnt - 1

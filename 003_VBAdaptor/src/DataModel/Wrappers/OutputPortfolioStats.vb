@@ -132,7 +132,7 @@ Public Module OutputPortfolioStats
             If Not xmlInput.OutPortfolioStats Is Nothing Then
                 If Not xmlInput.OutPortfolioStats.PtflAll Is Nothing Then
                     If Not xmlInput.OutPortfolioStats.PtflAll.TopOblgList Is Nothing Then
-                        For Each val In xmlInput.OutPortfolioStats.PtflAll.TopOblgList
+                        For Each val As SISPair In xmlInput.OutPortfolioStats.PtflAll.TopOblgList
                             If Not val Is Nothing And Not val.s Is Nothing Then
                                 ' Dictionary.Add throws ArgumentException on a duplicate key, so
                                 ' two top obligors with the same name stop the fill.
@@ -221,7 +221,7 @@ Public Module OutputPortfolioStats
                         idxLargeOblgList = 0
                         If Not xmlInput.OutPortfolioStats.PtflAll.CountryDistrib Is Nothing Then
                             loc = coords_("OutStatALLCountryDistStart")
-                            For Each val In xmlInput.OutPortfolioStats.PtflAll.CountryDistrib
+                            For Each val As SISPair In xmlInput.OutPortfolioStats.PtflAll.CountryDistrib
                                 ' Entries with a value of zero or below are skipped, so rows are
                                 ' packed with no gaps and countryRngXCnt counts only the rows
                                 ' written. For example, weights 0.4, 0, 0.6 give 2 rows.
@@ -238,7 +238,7 @@ Public Module OutputPortfolioStats
                         idxLargeOblgList = 0
                         loc = coords_("OutStatALLWALDistStart")
                         If Not xmlInput.OutPortfolioStats.PtflAll.WALDist Is Nothing Then
-                            For Each val In xmlInput.OutPortfolioStats.PtflAll.WALDist
+                            For Each val As SISPair In xmlInput.OutPortfolioStats.PtflAll.WALDist
                                 If Not IsNothing(val) Then
                                     cache(loc.TopLeft.Row + idxLargeOblgList, loc.TopLeft.Col + 0) = val.s
                                     cache(loc.TopLeft.Row + idxLargeOblgList, loc.TopLeft.Col + 1) = val.v
@@ -252,7 +252,7 @@ Public Module OutputPortfolioStats
                         loc = coords_("OutStatALLBaseRRDistStart")
                         If Not xmlInput.OutPortfolioStats.PtflAll.BaseRRDist Is Nothing Then
 
-                            For Each val In xmlInput.OutPortfolioStats.PtflAll.BaseRRDist
+                            For Each val As SISPair In xmlInput.OutPortfolioStats.PtflAll.BaseRRDist
                                 If Not IsNothing(val) Then
                                     cache(loc.TopLeft.Row + idxLargeOblgList, loc.TopLeft.Col + 0) = val.s
                                     cache(loc.TopLeft.Row + idxLargeOblgList, loc.TopLeft.Col + 1) = val.v
@@ -265,7 +265,7 @@ Public Module OutputPortfolioStats
                         idxLargeOblgList = 0
                         loc = coords_("OutStatALLPDDistStart")
                         If Not xmlInput.OutPortfolioStats.PtflAll.PDDist Is Nothing Then
-                            For Each val In xmlInput.OutPortfolioStats.PtflAll.PDDist
+                            For Each val As SISPair In xmlInput.OutPortfolioStats.PtflAll.PDDist
                                 If Not IsNothing(val) Then
                                     cache(loc.TopLeft.Row + idxLargeOblgList, loc.TopLeft.Col + 0) = val.s
                                     cache(loc.TopLeft.Row + idxLargeOblgList, loc.TopLeft.Col + 1) = val.v
@@ -283,7 +283,7 @@ Public Module OutputPortfolioStats
                             loc = coords_("OutStatALLAmoDistStart")
                             If Not xmlInput.OutPortfolioStats.PtflAll.AmoDist Is Nothing Then
 
-                                For Each val In xmlInput.OutPortfolioStats.PtflAll.AmoDist
+                                For Each val As SISPair In xmlInput.OutPortfolioStats.PtflAll.AmoDist
                                     If Not IsNothing(val) Then
                                         cache(loc.TopLeft.Row + idxLargeOblgList, loc.TopLeft.Col + 0) = val.s
                                         cache(loc.TopLeft.Row + idxLargeOblgList, loc.TopLeft.Col + 1) = val.v

@@ -590,24 +590,24 @@ Public Module OutputSimulationSummary
                 ' Foreclosed is taken from the first portfolio that has it, in the order All, ABS,
                 ' Corp, CorpSME, PF. It is written to the last column of the CFI_Foreclosed row.
                 If Not xmlInput.OutPortfolioProps.PtflAll Is Nothing AndAlso
-                       Not xmlInput.OutPortfolioProps.PtflAll.Foreclosed Is Nothing Then
+                       xmlInput.OutPortfolioProps.PtflAll.Foreclosed <> 0 Then
                     data(cpAux.TopLeft.Row, cpAux.BottomRight.Col) = xmlInput.OutPortfolioProps.PtflAll.Foreclosed
 
 
                 ElseIf Not xmlInput.OutPortfolioProps.PtflABS Is Nothing AndAlso
-                       Not xmlInput.OutPortfolioProps.PtflABS.Foreclosed Is Nothing Then
+                       xmlInput.OutPortfolioProps.PtflABS.Foreclosed <> 0 Then
                     data(cpAux.TopLeft.Row, cpAux.BottomRight.Col) = xmlInput.OutPortfolioProps.PtflABS.Foreclosed
 
                 ElseIf Not xmlInput.OutPortfolioProps.PtflCorp Is Nothing AndAlso
-                       Not xmlInput.OutPortfolioProps.PtflCorp.Foreclosed Is Nothing Then
+                       xmlInput.OutPortfolioProps.PtflCorp.Foreclosed <> 0 Then
                     data(cpAux.TopLeft.Row, cpAux.BottomRight.Col) = xmlInput.OutPortfolioProps.PtflCorp.Foreclosed
 
                 ElseIf Not xmlInput.OutPortfolioProps.PtflCorpSME Is Nothing AndAlso
-                       Not xmlInput.OutPortfolioProps.PtflCorpSME.Foreclosed Is Nothing Then
+                       xmlInput.OutPortfolioProps.PtflCorpSME.Foreclosed <> 0 Then
                     data(cpAux.TopLeft.Row, cpAux.BottomRight.Col) = xmlInput.OutPortfolioProps.PtflCorpSME.Foreclosed
 
                 ElseIf Not xmlInput.OutPortfolioProps.PtflPF Is Nothing AndAlso
-                       Not xmlInput.OutPortfolioProps.PtflPF.Foreclosed Is Nothing Then
+                       xmlInput.OutPortfolioProps.PtflPF.Foreclosed <> 0 Then
                     data(cpAux.TopLeft.Row, cpAux.BottomRight.Col) = xmlInput.OutPortfolioProps.PtflPF.Foreclosed
                 End If
 

@@ -1104,7 +1104,7 @@ Public Module SMEPortfolio
                 Dim block1RowCnt As Integer = System.Math.Max(numAssets, System.Math.Max(numIssuers, numCollateral))
 
                 'trim the excess data!
-                Dim objectData2(0 To block1RowCnt + coord.TopLeft.Item(coords_.FirstCell).Row, 0 To objectData.GetLength(1) - 1) As Object
+                Dim objectData2(0 To block1RowCnt + coord.TopLeft.RelativeTo(coords_.FirstCell).Row, 0 To objectData.GetLength(1) - 1) As Object
                 Array.Copy(objectData, objectData2, objectData2.Length)
                 'relies on empty cell at end to trap end of block
                 block_ = New Block(topLeft_, objectData2, blockName_)
@@ -1179,7 +1179,7 @@ Public Module SMEPortfolio
                 Dim block1RowCnt As Integer = System.Math.Max(numAssets, System.Math.Max(numIssuers, numCollateral))
 
                 'trim the excess data!
-                Dim objData2(0 To block1RowCnt + coord.TopLeft.Item(coords_.FirstCell).Row, 0 To objData.GetLength(1) - 1) As Object
+                Dim objData2(0 To block1RowCnt + coord.TopLeft.RelativeTo(coords_.FirstCell).Row, 0 To objData.GetLength(1) - 1) As Object
                 Array.Copy(objData, objData2, objData2.Length)
                 block_ = New Block(topLeft_, objData2, blockName_)
 
@@ -1341,7 +1341,7 @@ Public Module SMEPortfolio
             Dim corpIndList As List(Of String) = ValidationData.Instance().GetCorpIndustryList()
             Dim corpCountryList As List(Of String) = ValidationData.Instance().GetCountryList()
             Dim corpCountryListSME As List(Of String) = ValidationData.Instance().GetCountryListSME()
-            Dim corpGallemexList As List(Of String) = ValidationData.Instance().GetGallemexRatingsList()
+            Dim corpGallemexList As List(Of String) = ValidationData.Instance().GetFitchRatingsList()
             Dim DeliquencyList As List(Of String) = ValidationData.Instance().GetRatingStatusList()
             Dim yesList As List(Of String) = ValidationData.Instance().GetYesList()
             Dim isCollCovered As List(Of String) = ValidationData.Instance().GetCapList()
