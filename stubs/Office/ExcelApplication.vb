@@ -148,8 +148,16 @@ Namespace Microsoft.Office.Interop.Excel
     Public Sub Quit()
       If Not CloseBooks() Then Return
       visible_ = False
-      If window_ IsNot Nothing Then window_.CloseByCode()
+      Dim w As ExcelWindow = window_
       window_ = Nothing
+      If w IsNot Nothing Then w.CloseByCode()
+    End Sub
+
+    Friend Sub WindowClosed(window As ExcelWindow)
+      If window_ Is window Then
+        window_ = Nothing
+        visible_ = False
+      End If
     End Sub
 
     Friend Function CloseBooks() As Boolean

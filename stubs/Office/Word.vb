@@ -81,6 +81,7 @@ Namespace Microsoft.Office.Interop.Word
                                              System.Windows.Forms.Application.Run(window_)
                                            End Sub)
             th.SetApartmentState(Threading.ApartmentState.STA)
+            th.IsBackground = True
             th.Start()
           End If
         End If
