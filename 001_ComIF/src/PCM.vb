@@ -14,15 +14,15 @@ Public Class PCM
     Public Const EventsId As String = "4ed7ff74-71bb-4426-bf8c-2cf1affe7d1f"
     'delegate type for the calllback
     Protected Delegate Function ProgressReportingCallBack(ByVal _pct As Integer) As Boolean
-    Protected Declare Function FPCM Lib "FitchPCM.dll" Alias "FPCM_RunSimulation" (
-                      <MarshalAs(UnmanagedType.AnsiBStr)> ByRef xmlFilePath As String,
-                      <MarshalAs(UnmanagedType.AnsiBStr)> ByRef xmlFileNameInput As String,
-                      <MarshalAs(UnmanagedType.AnsiBStr)> ByRef xmlFileNameOutput As String,
+    Protected Declare Function FPCM Lib "GallemexPCM.dll" Alias "FPCM_RunSimulation" (
+                      <MarshalAs(UnmanagedType.LPStr)> ByRef xmlFilePath As String,
+                      <MarshalAs(UnmanagedType.LPStr)> ByRef xmlFileNameInput As String,
+                      <MarshalAs(UnmanagedType.LPStr)> ByRef xmlFileNameOutput As String,
                                     pct As ProgressReportingCallBack) As Boolean
-    Protected Declare Function FPCMI Lib "FitchPCM.dll" Alias "FPCM_InterpolateResults" (
-                      <MarshalAs(UnmanagedType.AnsiBStr)> ByRef xmlFilePath As String,
-                      <MarshalAs(UnmanagedType.AnsiBStr)> ByRef xmlFileNameInput As String,
-                      <MarshalAs(UnmanagedType.AnsiBStr)> ByRef xmlFileNameOutput As String,
+    Protected Declare Function FPCMI Lib "GallemexPCM.dll" Alias "FPCM_InterpolateResults" (
+                      <MarshalAs(UnmanagedType.LPStr)> ByRef xmlFilePath As String,
+                      <MarshalAs(UnmanagedType.LPStr)> ByRef xmlFileNameInput As String,
+                      <MarshalAs(UnmanagedType.LPStr)> ByRef xmlFileNameOutput As String,
                       runModelFlag As Boolean,
                       <MarshalAs(UnmanagedType.LPArray, SizeParamIndex:=5)> warfs() As Double, warfNum As Integer,
                       <MarshalAs(UnmanagedType.LPArray, SizeParamIndex:=7)> warrs() As Double, warrNum As Integer,
@@ -75,6 +75,8 @@ Public Class PCM
 
             fitchWasRun = FPCM(xmlFilePathEsc, xmlInputFileName, xmlOutputFileName, AddressOf TestCallBackMethodDelegate)
             Directory.SetCurrentDirectory(currDir)
+            ' A run the engine reports as failed is handled like an exception below.
+            If Not fitchWasRun Then Throw New IOException("The engine reported a failed run.")
             logOut_.WriteLine("Run completed: " + Now.TimeOfDay.ToString())
 
             ' Return -1 for OK, 0 for error (Convert VB.NET Boolean to COM Boolean)
@@ -117,6 +119,7 @@ Public Class PCM
             fitchWasRun = FPCMI(xmlFilePathEsc, xmlInputFileName, xmlInputFileName, runSim, warfs, warfs.Length, warrs, warrs.Length, AddressOf TestCallBackMethodDelegate)
 
             Directory.SetCurrentDirectory(currDir)
+            If Not fitchWasRun Then Throw New IOException("The engine reported a failed run.")
 
             logOut_.WriteLine("Run completed: " + Now.TimeOfDay.ToString())
 

@@ -31,13 +31,13 @@ Namespace Processes
         ''' be representable in the system code page. The call is synchronous, and progress is
         ''' reported through pct while it runs.
         ''' </summary>
-        Protected Declare Ansi Sub FPCM_RunSimulation Lib "GallemexPCM.dll" (ByRef xmlFilePath As String, ByRef xmlFileNameInput As String, ByRef xmlFileNameOutput As String, ByVal pct As ProgressReportingCallBack)
+        Protected Declare Ansi Sub FPCM_RunSimulation Lib "GallemexPCM.dll" (<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFilePath As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFileNameInput As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFileNameOutput As String, ByVal pct As ProgressReportingCallBack)
 
-        Protected Declare Ansi Sub FPCM_CalculateStats Lib "GallemexPCM.dll" (ByRef xmlFilePath As String, ByRef xmlFileNameInput As String, ByRef xmlFileNameOutput As String, ByVal pct As ProgressReportingCallBack)
+        Protected Declare Ansi Sub FPCM_CalculateStats Lib "GallemexPCM.dll" (<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFilePath As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFileNameInput As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFileNameOutput As String, ByVal pct As ProgressReportingCallBack)
 
-        Protected Declare Ansi Sub FPCMPF_RunSimulation Lib "GallemexPCM.dll" (ByRef xmlFilePath As String, ByRef xmlFileNameInput As String, ByRef xmlFileNameOutput As String, ByVal pct As ProgressReportingCallBack)
+        Protected Declare Ansi Sub FPCMPF_RunSimulation Lib "GallemexPCM.dll" (<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFilePath As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFileNameInput As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFileNameOutput As String, ByVal pct As ProgressReportingCallBack)
 
-        Protected Declare Ansi Sub FPCMPF_CalculateStats Lib "GallemexPCM.dll" (ByRef xmlFilePath As String, ByRef xmlFileNameInput As String, ByRef xmlFileNameOutput As String, ByVal pct As ProgressReportingCallBack)
+        Protected Declare Ansi Sub FPCMPF_CalculateStats Lib "GallemexPCM.dll" (<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFilePath As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFileNameInput As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFileNameOutput As String, ByVal pct As ProgressReportingCallBack)
 
 #End Region
 
