@@ -75,8 +75,6 @@ Public Class PCM
 
             fitchWasRun = FPCM(xmlFilePathEsc, xmlInputFileName, xmlOutputFileName, AddressOf TestCallBackMethodDelegate)
             Directory.SetCurrentDirectory(currDir)
-            ' A run the engine reports as failed is handled like an exception below.
-            If Not fitchWasRun Then Throw New IOException("The engine reported a failed run.")
             logOut_.WriteLine("Run completed: " + Now.TimeOfDay.ToString())
 
             ' Return -1 for OK, 0 for error (Convert VB.NET Boolean to COM Boolean)
@@ -119,7 +117,6 @@ Public Class PCM
             fitchWasRun = FPCMI(xmlFilePathEsc, xmlInputFileName, xmlInputFileName, runSim, warfs, warfs.Length, warrs, warrs.Length, AddressOf TestCallBackMethodDelegate)
 
             Directory.SetCurrentDirectory(currDir)
-            If Not fitchWasRun Then Throw New IOException("The engine reported a failed run.")
 
             logOut_.WriteLine("Run completed: " + Now.TimeOfDay.ToString())
 
