@@ -432,7 +432,7 @@ Public Class pvWrapperOutputPortPFStats
         c = coords_("OutStatPFCountryDistStart")
         ' The array has one slot per row of the named range. With rows 10 to 29, arrCnt is 20.
         ' Rows with no string in column 0 leave their slot Nothing.
-        Dim arrCnt As Int32 = c.BottomRight.row_ - c.TopLeft.Row + 1
+        Dim arrCnt As Int32 = c.BottomRight.Row - c.TopLeft.Row + 1
         Dim countryDistArray(arrCnt - 1) As SISPair
 
         For i = 0 To arrCnt - 1
@@ -449,7 +449,7 @@ Public Class pvWrapperOutputPortPFStats
 
 
         c = coords_("OutStatPFRatingDistStart")
-        arrCnt = c.BottomRight.row_ - c.TopLeft.Row + 1
+        arrCnt = c.BottomRight.Row - c.TopLeft.Row + 1
         Dim ratingDistArray(arrCnt - 1) As SISPair
 
         For i = 0 To arrCnt - 1
@@ -464,7 +464,7 @@ Public Class pvWrapperOutputPortPFStats
 
         ' wal dist
         c = coords_("OutStatPFWALDistStart")
-        arrCnt = c.BottomRight.row_ - c.TopLeft.Row + 1
+        arrCnt = c.BottomRight.Row - c.TopLeft.Row + 1
         Dim waldistArray(arrCnt - 1) As SISPair
 
         For i = 0 To arrCnt - 1
@@ -479,7 +479,7 @@ Public Class pvWrapperOutputPortPFStats
 
         ' basedRR dist
         c = coords_("OutStatPFRRDistStart")
-        arrCnt = c.BottomRight.row_ - c.TopLeft.Row + 1
+        arrCnt = c.BottomRight.Row - c.TopLeft.Row + 1
         Dim basedistArray(arrCnt - 1) As SISPair
 
         For i = 0 To arrCnt - 1
@@ -494,7 +494,7 @@ Public Class pvWrapperOutputPortPFStats
 
         ' amo dist
         c = coords_("OutStatPFAmoDistStart")
-        arrCnt = c.BottomRight.row_ - c.TopLeft.Row + 1
+        arrCnt = c.BottomRight.Row - c.TopLeft.Row + 1
         Dim amodistArray(arrCnt - 1) As SISPair
 
         For i = 0 To arrCnt - 1
