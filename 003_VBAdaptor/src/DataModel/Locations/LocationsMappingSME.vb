@@ -78,7 +78,7 @@ Namespace DataModel.Locations
         End Property
         Protected Overridable ReadOnly Property IndustryFitch() As PcmTypes.XlCoordinate
             Get
-                Return pvUtilities.GetShiftedCoord(locs_, "MapIndustryFitch", 1, 0)
+                Return pvUtilities.GetShiftedCoord(locs_, "MapIndustryGallemex", 1, 0)
             End Get
         End Property
         Protected Overridable ReadOnly Property CltTypeIN() As PcmTypes.XlCoordinate
@@ -88,7 +88,7 @@ Namespace DataModel.Locations
         End Property
         Protected Overridable ReadOnly Property CltTypeFitch() As PcmTypes.XlCoordinate
             Get
-                Return pvUtilities.GetShiftedCoord(locs_, "MapCltTypeFitch", 1, 0)
+                Return pvUtilities.GetShiftedCoord(locs_, "MapCltTypeGallemex", 1, 0)
             End Get
         End Property
         Protected Overridable ReadOnly Property BankIRIN() As PcmTypes.XlCoordinate
@@ -108,7 +108,7 @@ Namespace DataModel.Locations
         End Property
         Protected Overridable ReadOnly Property AmoMethodFitch() As PcmTypes.XlCoordinate
             Get
-                Return pvUtilities.GetShiftedCoord(locs_, "MapAmoMethodFitch", 1, 0)
+                Return pvUtilities.GetShiftedCoord(locs_, "MapAmoMethodGallemex", 1, 0)
             End Get
         End Property
         Protected Overridable ReadOnly Property PayFrequIN() As PcmTypes.XlCoordinate
@@ -118,7 +118,7 @@ Namespace DataModel.Locations
         End Property
         Protected Overridable ReadOnly Property PayFrequFitch() As PcmTypes.XlCoordinate
             Get
-                Return pvUtilities.GetShiftedCoord(locs_, "MapPayFrequFitch", 1, 0)
+                Return pvUtilities.GetShiftedCoord(locs_, "MapPayFrequGallemex", 1, 0)
             End Get
         End Property
         Protected Overridable ReadOnly Property SMEIRBasisIN() As PcmTypes.XlCoordinate
@@ -128,7 +128,7 @@ Namespace DataModel.Locations
         End Property
         Protected Overridable ReadOnly Property SMEIRBasisFitch() As PcmTypes.XlCoordinate
             Get
-                Return pvUtilities.GetShiftedCoord(locs_, "MapSMEIRBasisFitch", 1, 0)
+                Return pvUtilities.GetShiftedCoord(locs_, "MapSMEIRBasisGallemex", 1, 0)
             End Get
         End Property
 #End Region
@@ -140,17 +140,17 @@ Namespace DataModel.Locations
                 ' the start at 1, each area spans 50,000 positions whatever the table's length,
                 ' and entries past that are out of reach.
                 .Add("MapIndustryIN", New CoordinatePair(Me.IndustryIn, pvUtilities.GetShiftedCoord(locs_, "MapIndustryIN", 50000, 0)))
-                .Add("MapIndustryFitch", New CoordinatePair(Me.IndustryFitch, pvUtilities.GetShiftedCoord(locs_, "MapIndustryFitch", 50000, 0)))
+                .Add("MapIndustryGallemex", New CoordinatePair(Me.IndustryFitch, pvUtilities.GetShiftedCoord(locs_, "MapIndustryGallemex", 50000, 0)))
                 .Add("MapCltTypeIN", New CoordinatePair(Me.CltTypeIN, pvUtilities.GetShiftedCoord(locs_, "MapCltTypeIN", 50000, 0)))
-                .Add("MapCltTypeFitch", New CoordinatePair(Me.CltTypeFitch, pvUtilities.GetShiftedCoord(locs_, "MapCltTypeFitch", 50000, 0)))
+                .Add("MapCltTypeGallemex", New CoordinatePair(Me.CltTypeFitch, pvUtilities.GetShiftedCoord(locs_, "MapCltTypeGallemex", 50000, 0)))
                 .Add("MapBankIRIN", New CoordinatePair(Me.BankIRIN, pvUtilities.GetShiftedCoord(locs_, "MapBankIRIN", 50000, 0)))
                 .Add("MapBankIRPD", New CoordinatePair(Me.BankIRPD, pvUtilities.GetShiftedCoord(locs_, "MapBankIRPD", 50000, 0)))
                 .Add("MapAmoMethodIN", New CoordinatePair(Me.AmoMethodIN, pvUtilities.GetShiftedCoord(locs_, "MapAmoMethodIN", 50000, 0)))
-                .Add("MapAmoMethodFitch", New CoordinatePair(Me.AmoMethodFitch, pvUtilities.GetShiftedCoord(locs_, "MapAmoMethodFitch", 50000, 0)))
+                .Add("MapAmoMethodGallemex", New CoordinatePair(Me.AmoMethodFitch, pvUtilities.GetShiftedCoord(locs_, "MapAmoMethodGallemex", 50000, 0)))
                 .Add("MapPayFrequIN", New CoordinatePair(Me.PayFrequIN, pvUtilities.GetShiftedCoord(locs_, "MapPayFrequIN", 50000, 0)))
-                .Add("MapPayFrequFitch", New CoordinatePair(Me.PayFrequFitch, pvUtilities.GetShiftedCoord(locs_, "MapPayFrequFitch", 50000, 0)))
+                .Add("MapPayFrequGallemex", New CoordinatePair(Me.PayFrequFitch, pvUtilities.GetShiftedCoord(locs_, "MapPayFrequGallemex", 50000, 0)))
                 .Add("MapSMEIRBasisIN", New CoordinatePair(Me.SMEIRBasisIN, pvUtilities.GetShiftedCoord(locs_, "MapSMEIRBasisIN", 50000, 0)))
-                .Add("MapSMEIRBasisFitch", New CoordinatePair(Me.SMEIRBasisFitch, pvUtilities.GetShiftedCoord(locs_, "MapSMEIRBasisFitch", 50000, 0)))
+                .Add("MapSMEIRBasisGallemex", New CoordinatePair(Me.SMEIRBasisFitch, pvUtilities.GetShiftedCoord(locs_, "MapSMEIRBasisGallemex", 50000, 0)))
             End With
         End Sub
     End Class
