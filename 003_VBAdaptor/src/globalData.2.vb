@@ -35,6 +35,136 @@ Partial Public Module globalData
         End Function
 
         ''' <summary>
+        ''' Fills every list and map. Lists hold lower-case entries where the validators compare
+        ''' lower-cased cells against them and the drop-down writers capitalise them; the country,
+        ''' industry, sub-sector and collateral type lists keep their display case (the validators
+        ''' lower-case them). The one-year PDs are placeholders, not criteria figures.
+        ''' </summary>
+        Private Sub New()
+            fitchratingList_ = New List(Of String)({"aaa", "aa+", "aa", "aa-", "a+", "a", "a-", "bbb+", "bbb", "bbb-", _
+                                                    "bb+", "bb", "bb-", "b+", "b", "b-", "ccc", "cc", "c"})
+            moodyratingList_ = New List(Of String)({"aaa", "aa1", "aa2", "aa3", "a1", "a2", "a3", "baa1", "baa2", "baa3", _
+                                                    "ba1", "ba2", "ba3", "b1", "b2", "b3", "caa1", "caa2", "caa3", "ca", "c"})
+            ocuRatingStressList_ = New List(Of String)(fitchratingList_)
+            zeroRRRatingList_ = New List(Of String)(fitchratingList_)
+            ' rating status: veRatingStatus, its "blank" member being the empty cell
+            ratingstatusList_ = New List(Of String)
+            For Each s As String In [Enum].GetNames(GetType(veRatingStatus))
+                ratingstatusList_.Add(If(s = veRatingStatus.blank.ToString, "", s.ToLower))
+            Next
+            mapRatingsToOneYearPds_ = New Dictionary(Of String, Double)
+            Dim pds() As Double = {0.0001, 0.0002, 0.0003, 0.0004, 0.0006, 0.0008, 0.001, 0.0015, 0.0022, 0.0035, _
+                                   0.006, 0.009, 0.014, 0.02, 0.028, 0.04, 0.12, 0.25, 0.5}
+            For i As Integer = 0 To fitchratingList_.Count - 1
+                mapRatingsToOneYearPds_.Add(fitchratingList_(i), pds(i))
+            Next
+            ' rows of the rating scenario table: AAA to CCC, then the mean (CashflowModelInputs keeps
+            ' "b", "b-", "ccc" and "mean", the last four, at the base case)
+            mapRatingToIndex_ = New Dictionary(Of String, Integer)
+            For i As Integer = 0 To fitchratingList_.IndexOf("ccc")
+                mapRatingToIndex_.Add(fitchratingList_(i), i)
+            Next
+            mapRatingToIndex_.Add("mean", mapRatingToIndex_.Count)
+
+            yesList_ = New List(Of String)({"yes"})
+            yesnoList_ = New List(Of String)({"yes", "no"})
+            yesnoblankList_ = New List(Of String)({"yes", "no", ""})
+            capList_ = New List(Of String)(yesnoList_)
+            ocuSelectionBasisList_ = New List(Of String)({"one", "all"})
+            dealModeList_ = New List(Of String)
+            mapOldDealModeToNewDealMode_ = New Dictionary(Of String, String)
+            For Each s As String In [Enum].GetNames(GetType(DealModes))
+                dealModeList_.Add(s.ToLower)
+                mapOldDealModeToNewDealMode_.Add(s.ToLower, s)
+            Next
+
+            countryList_ = New List(Of String)({"Australia", "Austria", "Belgium", "Brazil", "Canada", "China", "Denmark", "Finland", _
+                                                "France", "Germany", "Greece", "Ireland", "Italy", "Japan", "Luxembourg", "Mexico", _
+                                                "Netherlands", "Norway", "Portugal", "Spain", "Sweden", "Switzerland", _
+                                                "United Kingdom", "United States"})
+            countryListSME_ = New List(Of String)({"Belgium", "France", "Germany", "Greece", "Ireland", "Italy", "Netherlands", _
+                                                   "Portugal", "Spain", "United Kingdom"})
+            groupOneCountryList_ = New List(Of String)
+            corpIndustryList_ = New List(Of String)({"Aerospace & Defence", "Automobiles", "Banking & Finance", "Broadcasting & Media", _
+                                                     "Building & Materials", "Business Services", "Chemicals", "Computers & Electronics", _
+                                                     "Consumer Products", "Energy", "Food & Beverage", "Healthcare", "Industrials", _
+                                                     "Insurance", "Leisure & Entertainment", "Metals & Mining", "Real Estate", "Retail", _
+                                                     "Telecommunications", "Transportation", "Utilities"})
+            pfIndustryList_ = New List(Of String)({"Power", "Transport", "Social Infrastructure", "Water", "Telecommunications", "Oil & Gas"})
+            smeNACECodeList_ = New List(Of String)
+            For c As Integer = Asc("A") To Asc("U")
+                smeNACECodeList_.Add(Chr(c))
+            Next
+
+            corpSeniorityList_ = New List(Of String)({"senior secured", "senior unsecured", "subordinated"})
+            reitSeniorityList_ = New List(Of String)(corpSeniorityList_)
+            absSeniorityList_ = New List(Of String)({"senior", "mezzanine", "junior"})
+            pfSeniorityList_ = New List(Of String)({"senior", "subordinated"})
+            absSubSectorList_ = New List(Of String)({"RMBS", "CMBS", "Auto ABS", "Credit Card ABS", "Consumer ABS", "Student Loan ABS", _
+                                                     "Leasing ABS", "SME CLO", "CDO", "REIT"})
+            absVintageList = New List(Of String)
+            For y As Integer = 1990 To Today.Year
+                absVintageList.Add(y.ToString)
+            Next
+
+            ' old names map to the current ones; a name that never changed maps to its display form
+            mapOldCorpSeniorityToNewCategories_ = New Dictionary(Of String, String)
+            For Each s As String In corpSeniorityList_
+                mapOldCorpSeniorityToNewCategories_.Add(s, pvUtilities.CapitaliseSentance(s))
+            Next
+            mapOldABSSeniorityToNewCategories_ = New Dictionary(Of String, String)
+            For Each s As String In absSeniorityList_
+                mapOldABSSeniorityToNewCategories_.Add(s, pvUtilities.Capitalise(s))
+            Next
+            mapOldCorpIndustryToNewIndustry_ = New Dictionary(Of String, String)
+            For Each s As String In corpIndustryList_
+                mapOldCorpIndustryToNewIndustry_.Add(s.ToLower, s)
+            Next
+            mapOldCorpCountryIndustryToNewCountryIndustry_ = New Dictionary(Of String, String)
+            mapOldCorpSectorToNewSector_ = New Dictionary(Of String, String)
+            ' share of an SME loan covered by collateral, by seniority
+            mapOldSMESeniorityToCollateralPct_ = New Dictionary(Of String, Double) From {{"senior secured", 1.0}, {"senior unsecured", 0.0}, {"subordinated", 0.0}}
+
+            pfLocalRegions_ = New List(Of String)({"England", "Scotland", "Wales", "Northern Ireland", "Ontario", "Quebec", _
+                                                   "New South Wales", "Victoria", "Bavaria", "Catalonia", "Madrid", "Lombardy"})
+            Dim regionCountries() As String = {"United Kingdom", "United Kingdom", "United Kingdom", "United Kingdom", "Canada", "Canada", _
+                                               "Australia", "Australia", "Germany", "Spain", "Spain", "Italy"}
+            mapPfLocalRegionsToCountries_ = New Dictionary(Of String, String)
+            For i As Integer = 0 To pfLocalRegions_.Count - 1
+                mapPfLocalRegionsToCountries_.Add(pfLocalRegions_(i).ToLower, regionCountries(i))
+            Next
+
+            basisRateList_ = New List(Of String)({"fixed", "floating"})
+            defersList_ = New List(Of String)(yesnoList_)
+            defersListY_ = New List(Of String)({"yes"})
+            servDefList_ = New List(Of String)(yesnoList_)
+            servDefListN_ = New List(Of String)({"no"})
+            paymentOrderList_ = New List(Of Integer)({1, 2, 3, 4, 5, 6, 7, 8, 9, 10})
+            recDistList_ = New List(Of String)
+            ' the third entry is the blank replacement, and "bullet" is what a missing method loads as
+            smeLoanAmoMethod_ = New List(Of String)({"annuity", "linear", "bullet", "schedule"})
+            smeLoanPayFreq_ = New List(Of String)({"monthly", "quarterly", "semi-annual", "annual"})
+            smeCollateralType_ = New List(Of String)({"Residential Property", "Commercial Property", "Other"})
+
+            assetIDList_ = New List(Of String)
+            smeRMBSDDLocALL_ = New List(Of Tuple(Of String, String, String))
+            resiGlobalLocation_ = ""
+            resiGlobalPackageVersions_ = New Dictionary(Of String, String)
+            smeMapIndustry_ = New Dictionary(Of String, String)
+            smeMapCountry_ = New Dictionary(Of String, String)
+            smeMapAmoMethod_ = New Dictionary(Of String, String)
+            smeMapPayFrequ_ = New Dictionary(Of String, String)
+            smeMapCltType_ = New Dictionary(Of String, String)
+            smeMapCltLoc_ = New Dictionary(Of String, String)
+            smeMapBankIR_ = New Dictionary(Of String, String)
+            smeMapLoanIntBas = New Dictionary(Of String, String)
+
+            corpParameterBadCoords_ = New List(Of pvUtilities.ValidationErrorReport)
+            absParameterBadCoords_ = New List(Of pvUtilities.ValidationErrorReport)
+            pfParameterBadCoords_ = New List(Of pvUtilities.ValidationErrorReport)
+        End Sub
+
+        ''' <summary>
         ''' Only the flag is reset. instance_ and any references callers already hold still point to
         ''' the old object, with its lists and maps, until the next Instance call replaces it.
         ''' </summary>
