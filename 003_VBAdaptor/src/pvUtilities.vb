@@ -1003,6 +1003,115 @@ Public Module pvUtilities
     Return fail
   End Function
 
+  ''' <summary>
+  ''' Checks column _n of a correlation table: on every row whose name (column 0) is filled the value
+  ''' must be a number strictly between -1 and 1 and not 0. Bad cells go into _badCells.
+  ''' </summary>
+  Public Sub ValidateCorrelationsHelper(ByRef _data As Object(,), ByVal _area As CoordinatePair, ByRef _badCells As Collection, ByVal _n As Integer)
+    If _area Is Nothing Then Exit Sub
+    For r As Integer = _area.TopLeft.Row To Math.Min(_area.BottomRight.Row, _data.GetUpperBound(0))
+      If _data(r, _area.TopLeft.Col) IsNot Nothing AndAlso _data(r, _area.TopLeft.Col).ToString <> "" Then
+        Dim c As Integer = _area.TopLeft.Col + _n
+        If Not BadPortfolioNumericInput(_data(r, c), New XlCoordinate(r, c), _badCells, False, -1, 1) Then
+          If Math.Abs(CDbl(_data(r, c))) = 1 OrElse CDbl(_data(r, c)) = 0 Then
+            _badCells.Add(New XlCoordinate(r, c))
+          End If
+        End If
+      End If
+    Next
+  End Sub
+
+  ''' <summary>
+  ''' Compares column _n of a correlation table with the static table _tbl, row by row through the
+  ''' name in column 0. _k picks the static value: 0 av, 1 sv, 2 cv, 3 pv. A named row missing from
+  ''' the static table, or whose value differs, goes into _badCells.
+  ''' </summary>
+  Public Sub CheckStaticCorrelationsHelper(ByRef _data As Object(,), ByVal _area As CoordinatePair, ByRef _badCells As Collection, ByVal _n As Integer, ByVal _tbl As CEL(), ByVal _k As Integer)
+    If _area Is Nothing Then Exit Sub
+    Dim byName As New Dictionary(Of String, CEL)
+    If _tbl IsNot Nothing Then
+      For Each cel As CEL In _tbl
+        If cel IsNot Nothing AndAlso cel.s IsNot Nothing AndAlso Not byName.ContainsKey(LCase(Trim(cel.s))) Then
+          byName.Add(LCase(Trim(cel.s)), cel)
+        End If
+      Next
+    End If
+    For r As Integer = _area.TopLeft.Row To Math.Min(_area.BottomRight.Row, _data.GetUpperBound(0))
+      If _data(r, _area.TopLeft.Col) IsNot Nothing AndAlso _data(r, _area.TopLeft.Col).ToString <> "" Then
+        Dim coord As New XlCoordinate(r, _area.TopLeft.Col + _n)
+        Dim cel As CEL = Nothing
+        If byName.TryGetValue(LCase(Trim(_data(r, _area.TopLeft.Col).ToString)), cel) Then
+          Dim staticValue As Decimal
+          Select Case _k
+            Case 0 : staticValue = cel.av
+            Case 1 : staticValue = cel.sv
+            Case 2 : staticValue = cel.cv
+            Case Else : staticValue = cel.pv
+          End Select
+          CheckNumericEqual(_data(r, coord.Col), coord, _badCells, CDbl(staticValue))
+        Else
+          _badCells.Add(coord)
+        End If
+      End If
+    Next
+  End Sub
+
+  ''' <summary>
+  ''' Checks one group of OCU cells (keys "OCURatingStress" &amp; _group and so on): the rating stress
+  ''' holds a one-year PD (0 to 1), the stresses and thresholds are non-negative numbers, the minimum
+  ''' number of issuers a whole number and the selection basis one of the listed bases. A blank cell
+  ''' is left out of the XML and passes.
+  ''' </summary>
+  Public Sub ValidateOCUGroup(ByRef _data As Object(,), ByVal _areas As Dictionary(Of String, CoordinatePair), ByVal _group As String, ByRef _badCells As Collection)
+    Dim basis As List(Of String) = ValidationData.Instance.GetOCUSelectionBasisList()
+    Dim cp As CoordinatePair = Nothing
+    For Each key As String In New String() {"OCURatingStress", "OCURRStress", "OCUCorrelStress", "OCUMinNumIssuers", "OCUIssSizeThres", "OCUSelectionBasis", "OCUAggNtlThreshold"}
+      If _areas.TryGetValue(key & _group, cp) Then
+        Dim r As Integer = cp.TopLeft.Row
+        Dim c As Integer = cp.TopLeft.Col
+        Select Case key
+          Case "OCURatingStress" : BadPortfolioNumericInput(_data(r, c), New XlCoordinate(r, c), _badCells, True, 0, 1)
+          Case "OCUMinNumIssuers" : CheckIntInput(_data(r, c), New XlCoordinate(r, c), True, _badCells, 0)
+          Case "OCUSelectionBasis" : BadPortfolioStringInput(_data(r, c), New XlCoordinate(r, c), basis, True, _badCells)
+          Case Else : BadPortfolioNumericInput(_data(r, c), New XlCoordinate(r, c), _badCells, True, 0)
+        End Select
+      End If
+    Next
+  End Sub
+
+  ''' <summary>
+  ''' Marks the OCU cells of one group that differ from the static parameters _ics, as loading them
+  ''' would set them: a rating stress becomes its one-year PD, a missing aggregate threshold 0, other
+  ''' missing values are not compared.
+  ''' </summary>
+  Public Sub CheckOCUGroupEqualStatic(ByRef _data As Object(,), ByVal _areas As Dictionary(Of String, CoordinatePair), ByVal _group As String, ByVal _ics As TyICS, ByRef _badCells As Collection)
+    If _ics Is Nothing Then Exit Sub
+    Dim expected As New Dictionary(Of String, Object)
+    Dim pd As Double
+    If _ics.RatingStress IsNot Nothing Then
+      If ValidationData.Instance.GetMappingRatingsToOneYearPds().TryGetValue(_ics.RatingStress.v.ToLower(), pd) Then expected.Add("OCURatingStress", pd)
+    ElseIf _ics.PDStress IsNot Nothing Then
+      expected.Add("OCURatingStress", _ics.PDStress.v)
+    End If
+    If _ics.RRStress IsNot Nothing Then expected.Add("OCURRStress", _ics.RRStress.v)
+    If _ics.CorrelStress IsNot Nothing Then expected.Add("OCUCorrelStress", _ics.CorrelStress.v)
+    If _ics.MinNum IsNot Nothing Then expected.Add("OCUMinNumIssuers", _ics.MinNum.v)
+    If _ics.IssSizeThreshold IsNot Nothing Then expected.Add("OCUIssSizeThres", _ics.IssSizeThreshold.v)
+    If _ics.SelectBasis IsNot Nothing Then expected.Add("OCUSelectionBasis", _ics.SelectBasis.v)
+    expected.Add("OCUAggNtlThreshold", If(_ics.AggNtlThreshold Is Nothing, 0D, _ics.AggNtlThreshold.v))
+    Dim cp As CoordinatePair = Nothing
+    For Each e As KeyValuePair(Of String, Object) In expected
+      If _areas.TryGetValue(e.Key & _group, cp) Then
+        Dim coord As New XlCoordinate(cp.TopLeft.Row, cp.TopLeft.Col)
+        If TypeOf e.Value Is String Then
+          BadPortfolioStringValueInput(_data(coord.Row, coord.Col), coord, CStr(e.Value), False, _badCells)
+        Else
+          CheckNumericEqual(_data(coord.Row, coord.Col), coord, _badCells, CDbl(e.Value))
+        End If
+      End If
+    Next
+  End Sub
+
 #End Region
 
 #Region "PV Validation list handling"

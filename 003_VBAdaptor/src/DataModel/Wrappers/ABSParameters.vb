@@ -753,6 +753,21 @@ Namespace DataModel.Wrappers
                 ProtectSheet(topLeft_.Worksheet, "narses_sheets", True)
             End Sub
 
+            ''' <summary>
+            ''' Checks the ABS OCU cells.
+            ''' </summary>
+            Private Sub ValidateOCUFields(ByRef _badCoords As Collection)
+                ValidateOCUGroup(block_.AllData, InnerBlocksPresentHelper(coords_), "ABS", _badCoords)
+            End Sub
+
+            ''' <summary>
+            ''' Marks the ABS OCU cells that differ from the static ABS parameters.
+            ''' </summary>
+            Private Sub CheckOCUFieldsEqualStaticXML(ByRef _badCoords As Collection, ByRef _staticData As pvXML.IOData)
+                If _staticData.ParaICS Is Nothing Then Exit Sub
+                CheckOCUGroupEqualStatic(block_.AllData, InnerBlocksPresentHelper(coords_), "ABS", _staticData.ParaICS.AbsICSPara, _badCoords)
+            End Sub
+
         End Class
 
 

@@ -1287,6 +1287,25 @@ Namespace DataModel.Wrappers
                 ProtectSheet(Me.topLeft_.Worksheet, "SHEET_PROTECTION_PASSWORD", True)
             End Sub
 
+            ''' <summary>
+            ''' Checks the OCU cells of the corporate and the corporate SME groups.
+            ''' </summary>
+            Private Sub ValidateOCUFields(ByRef _badCoords As Collection)
+                Dim innerBlockLocations As Dictionary(Of String, PT.CoordinatePair) = InnerBlocksPresentHelper(coords_)
+                ValidateOCUGroup(block_.AllData, innerBlockLocations, "Corp", _badCoords)
+                ValidateOCUGroup(block_.AllData, innerBlockLocations, "SME", _badCoords)
+            End Sub
+
+            ''' <summary>
+            ''' Marks the OCU cells that differ from the static corporate and corporate SME parameters.
+            ''' </summary>
+            Private Sub CheckOCUFieldsEqualStaticXML(ByRef _badCoords As Collection, ByRef _staticData As pvXML.IOData)
+                If _staticData.ParaICS Is Nothing Then Exit Sub
+                Dim innerBlockLocations As Dictionary(Of String, PT.CoordinatePair) = InnerBlocksPresentHelper(coords_)
+                CheckOCUGroupEqualStatic(block_.AllData, innerBlockLocations, "Corp", _staticData.ParaICS.CorpICSPara, _badCoords)
+                CheckOCUGroupEqualStatic(block_.AllData, innerBlockLocations, "SME", _staticData.ParaICS.CorpSMEICSPara, _badCoords)
+            End Sub
+
         End Class
 
     End Module
