@@ -417,6 +417,66 @@ Public Module SimulationParams
             ProtectSheet(topLeft_.Worksheet, "<SHEET_PASSWORD>", True)
 
         End Sub
+
+        ''' <summary>
+        ''' Free entries: a portfolio name, an evaluation date and at least one simulation and one
+        ''' thread, all required because updatedSimParaClass converts each of them.
+        ''' </summary>
+        Private Sub ValidateNonLookupsHelper(ByRef _fatal As Collection)
+            Dim present As Dictionary(Of String, PcmTypes.CoordinatePair) = InnerBlocksPresentHelper(coords_)
+            Dim para As PcmTypes.CoordinatePair = Nothing
+            If present.TryGetValue("SimParamPortfolioName", para) Then
+                With para.TopLeft
+                    pvUtilities.BadPortfolioCheckStringInput(block_.AllData(.Row, .Col), New PcmTypes.XlCoordinate(.Row, .Col), False, _fatal)
+                End With
+            End If
+            If present.TryGetValue("SimParamEvaluationDate", para) Then
+                With para.TopLeft
+                    pvUtilities.BadPortfolioDateInput(block_.AllData(.Row, .Col), New PcmTypes.XlCoordinate(.Row, .Col), _fatal, False)
+                End With
+            End If
+            For Each key As String In New String() {"SimParamNumberSimulations", "SimParamNumberOfThreads"}
+                If present.TryGetValue(key, para) Then
+                    With para.TopLeft
+                        pvUtilities.CheckIntInput(block_.AllData(.Row, .Col), New PcmTypes.XlCoordinate(.Row, .Col), False, _fatal, 1)
+                    End With
+                End If
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' Drop-down entries: the deal mode is one of the deal modes, showing the portfolio default
+        ''' timing is yes or no.
+        ''' </summary>
+        Private Sub ValidateLookupsHelper(ByRef _fatal As Collection)
+            Dim present As Dictionary(Of String, PcmTypes.CoordinatePair) = InnerBlocksPresentHelper(coords_)
+            Dim para As PcmTypes.CoordinatePair = Nothing
+            If present.TryGetValue("SimParamDealMode", para) Then
+                With para.TopLeft
+                    pvUtilities.BadPortfolioStringInput(block_.AllData(.Row, .Col), New PcmTypes.XlCoordinate(.Row, .Col), globalData.ValidationData.Instance().getDealModeList(), False, _fatal)
+                End With
+            End If
+            If present.TryGetValue("SimParamShowPortfolioDefaultTiming", para) Then
+                With para.TopLeft
+                    pvUtilities.BadPortfolioStringInput(block_.AllData(.Row, .Col), New PcmTypes.XlCoordinate(.Row, .Col), globalData.ValidationData.Instance().GetYesNoList(), False, _fatal)
+                End With
+            End If
+        End Sub
+
+        ''' <summary>
+        ''' The two loading flags must read yes or no: SimPara loads only on "yes".
+        ''' </summary>
+        Private Sub ValidateLoadingFlagsHelper(ByRef _fatal As Collection)
+            Dim present As Dictionary(Of String, PcmTypes.CoordinatePair) = InnerBlocksPresentHelper(coords_)
+            Dim para As PcmTypes.CoordinatePair = Nothing
+            For Each key As String In New String() {"SimParamLoadSimParams", "SimParamLoadCorrelations"}
+                If present.TryGetValue(key, para) Then
+                    With para.TopLeft
+                        pvUtilities.BadPortfolioStringInput(block_.AllData(.Row, .Col), New PcmTypes.XlCoordinate(.Row, .Col), globalData.ValidationData.Instance().GetYesNoList(), False, _fatal)
+                    End With
+                End If
+            Next
+        End Sub
 #End Region
 
     End Class
