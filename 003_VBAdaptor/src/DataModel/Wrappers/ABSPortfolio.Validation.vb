@@ -1,5 +1,3 @@
-Imports VBAdaptor.PcmTypes
-
 Namespace DataModel.Wrappers
 
     Partial Public Module ABSPortfolio
@@ -18,15 +16,15 @@ Namespace DataModel.Wrappers
                 Dim _country As List(Of String) = vd.GetCountryList().ConvertAll(makeLowerCase)
                 Dim _subsector As List(Of String) = vd.GetABSSubSectorList().ConvertAll(makeLowerCase)
                 Dim _assetIDs As List(Of String) = vd.GetAssetIDList()
-                Dim _cpds As Dictionary(Of String, CoordinatePair) = InnerBlocksPresentHelper(coords_, 0)
-                Dim _sub As CoordinatePair = Nothing
+                Dim _cpds As Dictionary(Of String, PcmTypes.CoordinatePair) = InnerBlocksPresentHelper(coords_, 0)
+                Dim _sub As PcmTypes.CoordinatePair = Nothing
                 _cpds.TryGetValue("ABSSubSector", _sub)
                 Dim _nAss As Integer = NumberAssets()
-                For Each _area As KeyValuePair(Of String, CoordinatePair) In _cpds
+                For Each _area As KeyValuePair(Of String, PcmTypes.CoordinatePair) In _cpds
                     For c As Integer = _area.Value.TopLeft.Col To _area.Value.BottomRight.Col
                         For _ast As Integer = 0 To _nAss - 1
                             Dim r As Integer = _area.Value.TopLeft.Row + _ast
-                            Dim _xlc As New XlCoordinate(r, c)
+                            Dim _xlc As New PcmTypes.XlCoordinate(r, c)
                             Select Case _area.Key
                                 Case "ABSAssetId" : BadPortfolioStringID(_data(r, c), _xlc, _badCoords, False, _assetIDs)
                                 Case "ABSIssuerId" : BadPortfolioCheckStringInput(_data(r, c), _xlc, False, _badCoords)
@@ -66,11 +64,11 @@ Namespace DataModel.Wrappers
             Private Sub ValidateAssetOutputs(ByRef _data As Object(,), ByRef _badCoords As Collection)
                 Dim _fitch As List(Of String) = globalData.ValidationData.Instance().GetFitchRatingsList()
                 Dim _nAss As Integer = NumberAssets()
-                For Each _area As KeyValuePair(Of String, CoordinatePair) In InnerBlocksPresentHelper(coords_, 0)
+                For Each _area As KeyValuePair(Of String, PcmTypes.CoordinatePair) In InnerBlocksPresentHelper(coords_, 0)
                     Dim c As Integer = _area.Value.TopLeft.Col
                     For _ast As Integer = 0 To _nAss - 1
                         Dim r As Integer = _area.Value.TopLeft.Row + _ast
-                        Dim _xlc As New XlCoordinate(r, c)
+                        Dim _xlc As New PcmTypes.XlCoordinate(r, c)
                         Select Case _area.Key
                             Case "ABSFinalRatingStringOut", "ABSZeroRRRatingOut" : BadPortfolioStringInput(_data(r, c), _xlc, _fitch, True, _badCoords)
                             Case "ABSOneYearPDOut", "ABSWALPDOut", "ABSBaseCaseRROut", "ABSAAARROut", "ABSAARROut", "ABSARROut", "ABSBBBRROut", "ABSBBRROut", "ABSBRROut"
