@@ -1626,6 +1626,142 @@ Public Module SMEPortfolio
         End Sub
 
 
+        ''' <summary>
+        ''' Checks the asset, issuer and collateral rows. Required: asset ID (unique across the
+        ''' portfolios of this validation) with an issuer ID of the issuer table, notional (not
+        ''' negative), maturity and one-year PD; issuer ID (unique), industry and country; collateral
+        ''' ID (unique) with an asset ID of the asset table, type and value. Industry, collateral type,
+        ''' amortisation method, payment frequency and interest basis may also be a lender's label
+        ''' mapped on the mapping sheet. A blank amortisation method takes the blank replacement. The
+        ''' other columns may be blank, and must hold a listed value or a number in range when filled.
+        ''' </summary>
+        Private Sub ValidateAssets(ByRef _data As Object(,), ByRef _badCoords As Collection)
+            Dim vd As ValidationData = ValidationData.Instance()
+            Dim industries As List(Of String) = MappedList(vd.GetCorpIndustryList(), vd.GetUMapIndustry())
+            Dim cltTypes As List(Of String) = MappedList(vd.GetSMECollateralTypeList(), vd.GetUMapCltType())
+            Dim amoMethods As List(Of String) = MappedList(vd.GetSMEAmoProfileList(), vd.GetUMapAmoMethod())
+            Dim payFreqs As List(Of String) = MappedList(vd.GetSMEPayFreqList(), vd.GetUMapPayFrequ())
+            Dim irBases As List(Of String) = MappedList(vd.GetSAbasisRateList(), vd.GetUMapLoanIntBas())
+            Dim countries As List(Of String) = vd.GetCountryListSME().ConvertAll(makeLowerCase)
+            Dim assetIDs As List(Of String) = vd.GetAssetIDList()
+            Dim issuerIDsSeen As New List(Of String)
+            Dim collateralIDsSeen As New List(Of String)
+            Dim blocksPresent As Dictionary(Of String, CoordinatePair) = InnerBlocksPresentHelper(coords_, 0)
+            Dim issuerIDs As List(Of String) = ColumnValues(_data, blocksPresent, "SMEIssuerId", NumberIssuers())
+            Dim ownAssetIDs As List(Of String) = ColumnValues(_data, blocksPresent, "SMEAssetId", NumberAssets())
+            For Each area As KeyValuePair(Of String, CoordinatePair) In blocksPresent
+                ' issuer and collateral columns have their own row counts
+                Dim numRows As Integer = NumberAssets()
+                Select Case area.Key
+                    Case "SMEIssuerId", "SMEIssuerName", "SMEOCUSelection", "SMEIndustry", "SMECountry", "SMEIssuerSizeGroup" : numRows = NumberIssuers()
+                    Case "SMECollateralID", "SMECollateralAssetID", "SMECollatType", "SMECollatValue", "SMECollatValDate", "SMECollatMult", _
+                         "SMECollatPriorCharge", "SMECollatMrtgInscription", "SMECollatMrtgMandate", "SMECollatLocation" : numRows = NumberCollateral()
+                End Select
+                For c As Integer = area.Value.TopLeft.Col To area.Value.BottomRight.Col
+                    For row As Integer = 0 To numRows - 1
+                        Dim r As Integer = area.Value.TopLeft.Row + row
+                        Dim coord As New XlCoordinate(r, c)
+                        Select Case area.Key
+                            Case "SMEAssetId" : pvUtilities.BadPortfolioStringID(_data(r, c), coord, _badCoords, False, assetIDs)
+                            Case "SMEAssetIssuerID" : pvUtilities.BadPortfolioStringIDList(_data(r, c), coord, _badCoords, False, issuerIDs)
+                            Case "SMEMasterNotional" : pvUtilities.BadPortfolioNumericInput(_data(r, c), coord, _badCoords, False, 0)
+                            Case "SMEMaturity" : pvUtilities.BadPortfolioDateInput(_data(r, c), coord, _badCoords, False)
+                            Case "SMECurrentBalDate", "SMECollatValDate" : pvUtilities.BadPortfolioDateInput(_data(r, c), coord, _badCoords, True)
+                            Case "SMEOneYearPD" : pvUtilities.BadPortfolioNumericInput(_data(r, c), coord, _badCoords, False, 0, 1)
+                            Case "SMEDeliquency" : pvUtilities.CheckIntInput(_data(r, c), coord, True, _badCoords, 0)
+                            Case "SMELoanAmoMethod" : pvUtilities.BadPortfolioStringInput(_data(r, c), coord, amoMethods, True, _badCoords, vd.GetSMEAmoProfileBlankReplacement())
+                            Case "SMELoanPayFreq" : pvUtilities.BadPortfolioStringInput(_data(r, c), coord, payFreqs, True, _badCoords)
+                            Case "SMEIRBasis" : pvUtilities.BadPortfolioStringInput(_data(r, c), coord, irBases, True, _badCoords)
+                            Case "SMEAssetSpecificRRCapFlag" : pvUtilities.BadPortfolioStringInput(_data(r, c), coord, vd.GetCapList(), True, _badCoords)
+                            Case "SMEDPMultiplier", "SMERRMultiplier", "SMECollatMult", "SMECollatPriorCharge", "SMECollatMrtgInscription", "SMECollatMrtgMandate"
+                                pvUtilities.BadPortfolioNumericInput(_data(r, c), coord, _badCoords, True, 0)
+                            Case "SMELoanIR", "SMEIRMargin" : pvUtilities.BadPortfolioNumericInput(_data(r, c), coord, _badCoords, True)
+                            Case "SMEAssetSpecificRRStart" : pvUtilities.BadPortfolioNumericInput(_data(r, c), coord, _badCoords, True, 0, 1)
+                            Case "SMEIssuerId" : pvUtilities.BadPortfolioStringID(_data(r, c), coord, _badCoords, False, issuerIDsSeen)
+                            Case "SMEOCUSelection" : pvUtilities.BadPortfolioStringInput(_data(r, c), coord, vd.GetYesList(), True, _badCoords)
+                            Case "SMEIndustry" : pvUtilities.BadPortfolioStringInput(_data(r, c), coord, industries, False, _badCoords)
+                            Case "SMECountry" : pvUtilities.BadPortfolioStringInput(_data(r, c), coord, countries, False, _badCoords)
+                            Case "SMECollateralID" : pvUtilities.BadPortfolioStringID(_data(r, c), coord, _badCoords, False, collateralIDsSeen)
+                            Case "SMECollateralAssetID" : pvUtilities.BadPortfolioStringIDList(_data(r, c), coord, _badCoords, False, ownAssetIDs)
+                            Case "SMECollatType" : pvUtilities.BadPortfolioStringInput(_data(r, c), coord, cltTypes, False, _badCoords)
+                            Case "SMECollatValue" : pvUtilities.BadPortfolioNumericInput(_data(r, c), coord, _badCoords, False, 0)
+                        End Select
+                    Next
+                Next
+            Next
+            HasResiCollateral(NumberCollateral())
+        End Sub
+
+        ''' <summary>
+        ''' The listed values and the lender's labels mapped to them, lower case.
+        ''' </summary>
+        Private Function MappedList(ByVal _list As List(Of String), ByVal _map As Dictionary(Of String, String)) As List(Of String)
+            Dim result As List(Of String) = _list.ConvertAll(makeLowerCase)
+            If _map IsNot Nothing Then result.AddRange(New List(Of String)(_map.Keys).ConvertAll(makeLowerCase))
+            Return result
+        End Function
+
+        ''' <summary>
+        ''' The filled cells of the first _rows rows of one column, as text.
+        ''' </summary>
+        Private Function ColumnValues(ByRef _data As Object(,), ByVal _blocks As Dictionary(Of String, CoordinatePair), ByVal _key As String, ByVal _rows As Integer) As List(Of String)
+            Dim result As New List(Of String)
+            Dim pair As CoordinatePair = Nothing
+            If _blocks.TryGetValue(_key, pair) Then
+                For i As Integer = 0 To _rows - 1
+                    If CStr(_data(pair.TopLeft.Row + i, pair.TopLeft.Col)) <> "" Then result.Add(CStr(_data(pair.TopLeft.Row + i, pair.TopLeft.Col)))
+                Next
+            End If
+            Return result
+        End Function
+
+        ''' <summary>
+        ''' Checks the result columns: PDs and recovery rates lie between 0 and 1, the weighted
+        ''' average life and the expected loss are not negative. Blank cells (no run yet) pass.
+        ''' </summary>
+        Private Sub ValidateAssetOutputs(ByRef _data As Object(,), ByRef _badCoords As Collection)
+            Dim numAssets As Integer = NumberAssets()
+            For Each area As KeyValuePair(Of String, CoordinatePair) In InnerBlocksPresentHelper(coords_, 0)
+                Dim c As Integer = area.Value.TopLeft.Col
+                For ast As Integer = 0 To numAssets - 1
+                    Dim r As Integer = area.Value.TopLeft.Row + ast
+                    Dim coord As New XlCoordinate(r, c)
+                    Select Case area.Key
+                        Case "SMEOneYearPDOut", "SMEWALPDOut", "SMETenYearPDOut", "SMEBaseCaseRROut", "SMEAAARROut", "SMEAARROut", "SMEARROut", "SMEBBBRROut", "SMEBBRROut", "SMEBRROut"
+                            pvUtilities.BadPortfolioNumericInput(_data(r, c), coord, _badCoords, True, 0, 1)
+                        Case "SMEWeightedAverageMaturityOut", "SMEExpectedLoss" : pvUtilities.BadPortfolioNumericInput(_data(r, c), coord, _badCoords, True, 0)
+                        Case "SMEDPAdustmentOut" : pvUtilities.BadPortfolioNumericInput(_data(r, c), coord, _badCoords, True)
+                    End Select
+                Next
+            Next
+        End Sub
+
+        ''' <summary>
+        ''' The schedule's period row holds whole, rising periods; each asset's amounts under it are
+        ''' numbers, not negative. An amount under a blank period is bad: WriteToXML drops it.
+        ''' </summary>
+        Private Sub ValidateAmortisationSchedule(ByRef _data As Object(,), ByRef _badCoords As Collection)
+            Dim blocksPresent As Dictionary(Of String, CoordinatePair) = InnerBlocksPresentHelper(coords_, 0)
+            Dim periods As CoordinatePair = Nothing
+            Dim amounts As CoordinatePair = Nothing
+            If Not (blocksPresent.TryGetValue("SMEAmortisationScheduleStart", periods) AndAlso blocksPresent.TryGetValue("SMEAmortisationStart", amounts)) Then Exit Sub
+            Dim numAssets As Integer = NumberAssets()
+            Dim lastPeriod As Double = -1
+            For q As Integer = 0 To amounts.BottomRight.Col - amounts.TopLeft.Col
+                Dim pc As New XlCoordinate(periods.TopLeft.Row, periods.TopLeft.Col + q)
+                Dim hasPeriod As Boolean = CStr(_data(pc.Row, pc.Col)) <> ""
+                If hasPeriod AndAlso Not pvUtilities.CheckIntInput(_data(pc.Row, pc.Col), pc, False, _badCoords, 0) Then
+                    If CDbl(_data(pc.Row, pc.Col)) <= lastPeriod Then _badCoords.Add(pc)
+                    lastPeriod = CDbl(_data(pc.Row, pc.Col))
+                End If
+                For ast As Integer = 0 To numAssets - 1
+                    Dim ac As New XlCoordinate(amounts.TopLeft.Row + ast, amounts.TopLeft.Col + q)
+                    If CStr(_data(ac.Row, ac.Col)) = "" Then Continue For
+                    If Not pvUtilities.BadPortfolioNumericInput(_data(ac.Row, ac.Col), ac, _badCoords, False, 0) AndAlso Not hasPeriod Then _badCoords.Add(ac)
+                Next
+            Next
+        End Sub
+
     End Class
 
 End Module
