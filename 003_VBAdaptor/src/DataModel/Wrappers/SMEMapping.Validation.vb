@@ -24,15 +24,15 @@ Namespace DataModel.Wrappers
                     {"MapPayFrequIN", Tuple.Create("MapPayFrequGallemex", vd.GetSMEPayFreqList())},
                     {"MapSMEIRBasisIN", Tuple.Create("MapSMEIRBasisGallemex", vd.GetSAbasisRateList())},
                     {"MapBankIRIN", Tuple.Create("MapBankIRPD", CType(Nothing, List(Of String)))}}
-                Dim present As Dictionary(Of String, CoordinatePair) = InnerBlocksPresentHelper(coords_, 0)
-                Dim labels As CoordinatePair = Nothing
-                Dim targets As CoordinatePair = Nothing
+                Dim present As Dictionary(Of String, PcmTypes.CoordinatePair) = InnerBlocksPresentHelper(coords_, 0)
+                Dim labels As PcmTypes.CoordinatePair = Nothing
+                Dim targets As PcmTypes.CoordinatePair = Nothing
                 For Each table As KeyValuePair(Of String, Tuple(Of String, List(Of String))) In tables
                     If Not (present.TryGetValue(table.Key, labels) AndAlso present.TryGetValue(table.Value.Item1, targets)) Then Continue For
                     Dim seen As New List(Of String)
                     For i As Integer = 0 To NumberRows(_data, table.Key) - 1
-                        Dim lc As New XlCoordinate(labels.TopLeft.Row + i, labels.TopLeft.Col)
-                        Dim tc As New XlCoordinate(targets.TopLeft.Row + i, targets.TopLeft.Col)
+                        Dim lc As New PcmTypes.XlCoordinate(labels.TopLeft.Row + i, labels.TopLeft.Col)
+                        Dim tc As New PcmTypes.XlCoordinate(targets.TopLeft.Row + i, targets.TopLeft.Col)
                         pvUtilities.BadPortfolioStringID(_data(lc.Row, lc.Col), lc, _badCoords, False, seen)
                         If table.Value.Item2 Is Nothing Then
                             pvUtilities.BadPortfolioNumericInput(_data(tc.Row, tc.Col), tc, _badCoords, False, 0, 1)
