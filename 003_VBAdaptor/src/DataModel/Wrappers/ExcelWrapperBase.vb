@@ -372,7 +372,7 @@ Partial Public MustInherit Class ExcelWrapperBase
             ' Cell bounds are inclusive, so a first row of 0 and a last row of 9 read 10 rows.
             Dim numberRows As Integer = .LastCell.Row - .FirstCell.Row + 1
             Dim numberCols As Integer = .LastCell.Col - .FirstCell.Col + 1
-            Dim data(,) As Object = pvUtilities.GetData(_topLeft.Worksheet, _topLeft.Range, numberRows, numberCols)
+            Dim data(,) As Object = pvUtilities.GetData(Of Object)(_topLeft.Worksheet, _topLeft.Range, numberRows, numberCols)
             Return data
         End With
     End Function
