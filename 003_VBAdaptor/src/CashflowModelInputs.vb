@@ -118,7 +118,7 @@ Public Class CashflowModelInputs : Implements IDisposable
             Next
 
             _xmlInput.OutCashflowModel.CFIn_CureRateTiering.CFIn_CuredRDR = inputCuredRDR
-            _xmlInput.OutCashflowModel.CFIn_CureRateTiering.CFIn_CuredRDR = inputInputRDR
+            _xmlInput.OutCashflowModel.CFIn_CureRateTiering.CFIn_InputRDR = inputInputRDR
             _xmlInput.OutCashflowModel.CFIn_CureRateTiering.CFIn_CRTiers = inputCRTiers
 
             _xmlInput.OutCashflowModel.CFIn_CureRateTiering.CFIn_InputRRR = inputInputRRR
@@ -248,7 +248,7 @@ Public Class CashflowModelInputs : Implements IDisposable
 
             Next
 
-            _xmlInput.OutCashflowModel.CFIn_CureRateTiering.CFIn_CuredRDR = inputInputRDR
+            _xmlInput.OutCashflowModel.CFIn_CureRateTiering.CFIn_InputRDR = inputInputRDR
             _xmlInput.OutCashflowModel.CFIn_CureRateTiering.CFIn_CuredRDR = inputCuredRDR
             _xmlInput.OutCashflowModel.CFIn_CureRateTiering.CFIn_InputRRR = inputInputRRR
         End If

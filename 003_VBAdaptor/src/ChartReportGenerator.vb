@@ -466,6 +466,55 @@ Partial Public Class ChartReportGenerator
     End Sub
 
 
+    ''' <summary>
+    ''' One section per stats sheet in wksList, in list order, headed with the sheet's name: the
+    ''' tables and charts its get*TableEntries method collects, pictured one under the other. Each
+    ''' section is closed with a new-page break and secNo advanced past it, so the caller's next
+    ''' section starts empty.
+    ''' </summary>
+    Private Sub generateOutputTable(ByRef wrd As Microsoft.Office.Interop.Word.Application, ByRef doc As Microsoft.Office.Interop.Word.Document, ByRef wksList As List(Of Excel.Worksheet), ByRef secNo As Integer)
+        Dim shts As New Dictionary(Of String, Excel.Worksheet)
+        For Each wksl As Excel.Worksheet In wksList
+            shts(wksl.Name.ToString) = wksl
+        Next
+        Dim simSummWks As Excel.Worksheet = wksList.Find(Function(w) String.Compare(w.Name.ToString, "Simulation Summary", True) = 0)
+
+        For Each wksl As Excel.Worksheet In wksList
+            Dim tableElements As New List(Of Object)
+            If String.Compare(wksl.Name.ToString, "Portfolio Stats", True) = 0 Then
+                getPortStatEntries(wksl, simSummWks, tableElements)
+            ElseIf String.Compare(wksl.Name.ToString, "Corp Stats", True) = 0 Then
+                getCLOTableEntries(shts, simSummWks, tableElements)
+            ElseIf String.Compare(wksl.Name.ToString, "Corp SME Stats", True) = 0 Then
+                getSMETableEntries(shts, simSummWks, tableElements)
+            ElseIf String.Compare(wksl.Name.ToString, "ABS Stats", True) = 0 Then
+                getABSTableEntries(shts, simSummWks, tableElements)
+            ElseIf String.Compare(wksl.Name.ToString, "PF Stats", True) = 0 Then
+                getPFTableEntries(shts, simSummWks, tableElements)
+            Else
+                Continue For
+            End If
+
+            doc.Sections(secNo).Headers(Microsoft.Office.Interop.Word.WdHeaderFooterIndex.wdHeaderFooterPrimary).LinkToPrevious = False
+            Dim range As Microsoft.Office.Interop.Word.Range = doc.Sections(secNo).Headers(Microsoft.Office.Interop.Word.WdHeaderFooterIndex.wdHeaderFooterPrimary).Range
+            range.Fields.Add(range, Type:=Microsoft.Office.Interop.Word.WdFieldType.wdFieldPage)
+            range.Collapse(Microsoft.Office.Interop.Word.WdCollapseDirection.wdCollapseStart)
+            range.InsertAlignmentTab(2)
+            range.Text = wksl.Name.ToString
+            range = doc.Sections(secNo).Range()
+            range.Select()
+            ' Ranges and chart objects both take CopyPicture(Appearance, Format), late bound.
+            For Each tableElement As Object In tableElements
+                tableElement.CopyPicture(Excel.XlPictureAppearance.xlPrinter, Excel.XlCopyPictureFormat.xlPicture)
+                wrd.Selection.Paste()
+                wrd.Selection.TypeParagraph()
+            Next
+            range.Collapse(Microsoft.Office.Interop.Word.WdCollapseDirection.wdCollapseEnd)
+            range.InsertBreak(Microsoft.Office.Interop.Word.WdBreakType.wdSectionBreakNextPage)
+            secNo = secNo + 1
+        Next
+    End Sub
+
     Private Sub generateCashflowReport(ByRef wrd As Microsoft.Office.Interop.Word.Application, ByRef doc As Microsoft.Office.Interop.Word.Document, ByRef wksList As List(Of Excel.Worksheet), ByRef secNo As Integer)
         ' Sheets are found by name ignoring case. If either is absent, the null reference is
         ' caught below and this section stays partly filled.

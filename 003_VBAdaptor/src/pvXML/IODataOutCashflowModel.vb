@@ -239,6 +239,44 @@ Public Class IODataOutCashflowModelCFI_Para
     End Property
 End Class
 
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.1"),  _
+ System.SerializableAttribute(),  _
+ System.Diagnostics.DebuggerStepThroughAttribute(),  _
+ System.ComponentModel.DesignerCategoryAttribute("code"),  _
+ System.Xml.Serialization.XmlTypeAttribute(AnonymousType:=true)>  _
+Public Class IODataOutCashflowModelCFI_ParaCFI_CuredRDRMult
+    
+    Private cFI_CureRateField As TyDec
+    
+    Public Property CFI_CureRate() As TyDec
+        Get
+            Return Me.cFI_CureRateField
+        End Get
+        Set
+            Me.cFI_CureRateField = value
+        End Set
+    End Property
+End Class
+
+<System.CodeDom.Compiler.GeneratedCodeAttribute("xsd", "4.0.30319.1"),  _
+ System.SerializableAttribute(),  _
+ System.Diagnostics.DebuggerStepThroughAttribute(),  _
+ System.ComponentModel.DesignerCategoryAttribute("code"),  _
+ System.Xml.Serialization.XmlTypeAttribute(AnonymousType:=true)>  _
+Public Class IODataOutCashflowModelCFI_ParaCFI_Recovery
+    
+    Private cFI_Time_To_RecoveryField As TyDec
+    
+    Public Property CFI_Time_To_Recovery() As TyDec
+        Get
+            Return Me.cFI_Time_To_RecoveryField
+        End Get
+        Set
+            Me.cFI_Time_To_RecoveryField = value
+        End Set
+    End Property
+End Class
+
 ''' <summary>
 ''' Two TyDec values. Either may be absent from the XML and then reads back as Nothing.
 ''' </summary>

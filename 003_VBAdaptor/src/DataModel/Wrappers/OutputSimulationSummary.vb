@@ -242,6 +242,47 @@ Public Module OutputSimulationSummary
             pvUtilities.ProtectSheet(wsh, "<SHEET_PROTECTION_PASSWORD>", True)
 
         End Sub
+
+        ''' <summary>
+        ''' Checks the cells the cash-flow model inputs are built from. Both runs need RDR and RRR
+        ''' (columns 1 and 2) on every row of the rating table, the simulation's results. The SME
+        ''' run (isCLO False) also reads the cure rate, the tiers, the year-one haircuts, the CPR
+        ''' cases and the base default timing vector (fractions from 0 to 1) and the time to
+        ''' recovery (years, at least 0); a blank one would fail the run.
+        ''' </summary>
+        Public Overloads Function Validate(ByVal isCLO As Boolean) As pvUtilities.ValidationErrorReport
+            If Not IsValidWrapper Then
+                Return MyBase.Validate()
+            End If
+
+            Dim badCells As New Collection
+            ValidateNumericAreaHelper("Notes_RatingStart", 1, 2, -9999, -9999, badCells)
+            If Not isCLO Then
+                For Each name As String In New String() {"CFI_CureRate", "CFI_CRTiers", "CFI_DTVYearOneHC_Stress1", "CFI_DTVYearOneHC_Stress2", "CFI_CPRAss_BaseCase", "CFI_CPRAss_StressedCase"}
+                    ValidateNumericAreaHelper(name, 0, 0, 0, 1, badCells)
+                Next
+                ' The base vector is read from column 1 of CFI_DTVStart, beside its months.
+                ValidateNumericAreaHelper("CFI_DTVStart", 1, 1, 0, 1, badCells)
+                ValidateNumericAreaHelper("CFI_Time_To_Recovery", 0, 0, 0, -9999, badCells)
+            End If
+
+            Return New pvUtilities.ValidationErrorReport With {.SheetName = coords_.SheetName, .FirstCellName = coords_.FirstCellName,
+                .BadCells = New List(Of XlCoordinate)(pvUtilities.GetCoordsRelativeToCellA1(coords_.FirstCell, badCells))}
+        End Function
+
+        ''' <summary>
+        ''' Adds every cell of the named area's rows, in columns firstCol to lastCol from its left,
+        ''' that is blank, not numeric or outside minVal..maxVal (-9999: no bound).
+        ''' </summary>
+        Private Sub ValidateNumericAreaHelper(ByVal name As String, ByVal firstCol As Integer, ByVal lastCol As Integer, ByVal minVal As Double, ByVal maxVal As Double, ByRef badCells As Collection)
+            Dim cpAux As CoordinatePair = coords_(name)
+            For i As Integer = cpAux.TopLeft.Row To cpAux.BottomRight.Row
+                For j As Integer = cpAux.TopLeft.Col + firstCol To cpAux.TopLeft.Col + lastCol
+                    pvUtilities.BadPortfolioNumericInput(block_.AllData(i, j), New XlCoordinate(i, j), badCells, False, minVal, maxVal)
+                Next
+            Next
+        End Sub
+
         Public Sub ReadStaticXMLCLO(ByRef xmlInput As IOData)
 
             Dim cpAux As CoordinatePair
