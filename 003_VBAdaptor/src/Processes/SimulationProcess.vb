@@ -31,18 +31,18 @@ Namespace Processes
         ''' be representable in the system code page. The call is synchronous, and progress is
         ''' reported through pct while it runs.
         ''' </summary>
-        Protected Declare Ansi Sub FPCM_RunSimulation Lib "GallemexPCM.dll" (ByRef xmlFilePath As String, ByRef xmlFileNameInput As String, ByRef xmlFileNameOutput As String, ByVal pct As ProgressReportingCallBack)
+        Protected Declare Ansi Sub FPCM_RunSimulation Lib "GallemexPCM.dll" (<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFilePath As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFileNameInput As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFileNameOutput As String, ByVal pct As ProgressReportingCallBack)
 
-        Protected Declare Ansi Sub FPCM_CalculateStats Lib "GallemexPCM.dll" (ByRef xmlFilePath As String, ByRef xmlFileNameInput As String, ByRef xmlFileNameOutput As String, ByVal pct As ProgressReportingCallBack)
+        Protected Declare Ansi Sub FPCM_CalculateStats Lib "GallemexPCM.dll" (<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFilePath As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFileNameInput As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFileNameOutput As String, ByVal pct As ProgressReportingCallBack)
 
-        Protected Declare Ansi Sub FPCMPF_RunSimulation Lib "GallemexPCM.dll" (ByRef xmlFilePath As String, ByRef xmlFileNameInput As String, ByRef xmlFileNameOutput As String, ByVal pct As ProgressReportingCallBack)
+        Protected Declare Ansi Sub FPCMPF_RunSimulation Lib "GallemexPCM.dll" (<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFilePath As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFileNameInput As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFileNameOutput As String, ByVal pct As ProgressReportingCallBack)
 
-        Protected Declare Ansi Sub FPCMPF_CalculateStats Lib "GallemexPCM.dll" (ByRef xmlFilePath As String, ByRef xmlFileNameInput As String, ByRef xmlFileNameOutput As String, ByVal pct As ProgressReportingCallBack)
+        Protected Declare Ansi Sub FPCMPF_CalculateStats Lib "GallemexPCM.dll" (<System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFilePath As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFileNameInput As String, <System.Runtime.InteropServices.MarshalAs(System.Runtime.InteropServices.UnmanagedType.LPStr)> ByRef xmlFileNameOutput As String, ByVal pct As ProgressReportingCallBack)
 
 #End Region
 
         ''' <summary>
-        ''' Sheets are bound only when the model choice is PF or ModelsSelected. For any other
+        ''' Sheets are bound only when the model choice is PF or STANDARD. For any other
         ''' choice Initialise is never called, wrappers_ stays empty and every bulk operation below
         ''' does nothing.
         ''' </summary>
@@ -76,7 +76,7 @@ Namespace Processes
                 xmlUtils.UnserialiseMe(pcmIODataXMLStatic_, staticDataPFXML)
                 Initialise()
             Else
-                If (SimPara.Instance().ModelChoice = pvModels.ModelsSelected) Then
+                If (SimPara.Instance().ModelChoice = pvModels.STANDARD) Then
                     Dim staticDataXML As String = CombinePaths(New String() {dllPath_, "..", "staticdata\XML", "StaticData.xml"})
                     xmlUtils.UnserialiseMe(pcmIODataXMLStatic_, staticDataXML)
                     Initialise()
