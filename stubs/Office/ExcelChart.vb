@@ -46,6 +46,11 @@ Namespace Microsoft.Office.Interop.Excel
       End Get
     End Property
 
+    ''' <summary>Keeps the chart's title as the picture Word's Selection.Paste puts in.</summary>
+    Public Sub CopyPicture(Optional Appearance As XlPictureAppearance = XlPictureAppearance.xlScreen, Optional Format As XlCopyPictureFormat = XlCopyPictureFormat.xlPicture)
+      CopiedValues = New Object(,) {{chart_.ChartTitle.Text}}
+    End Sub
+
     ''' <summary>Takes the chart off its sheet.</summary>
     Public Sub Cut()
       sheet_.Charts.Remove(Me)
