@@ -13,6 +13,7 @@ Public Class CashflowReportTests
     Private Shared Function Start(ByRef wb As Excel.Workbook, Optional wal As Double = 58) As SimulationProcess
         VBAdaptor.globalData.ValidationData.Instance.Destruct()
         VBAdaptor.globalData.AssumptionsData.Instance.Destruct()
+        VBAdaptor.globalData.ValidationData.Instance.SetResiGlobalLocation(Path.GetFullPath(Path.Combine(BinDir, "..", "..", "stubs", "ResiGlobal")))
         wb = New Excel.Application().Workbooks.Open(Path.Combine(BinDir, "Resources", "Excel", "GallemexPCMStandard.xls"), ReadOnly:=True)
         Dim sp As New SimulationProcess(wb, BinDir)
         Dim io As New VBAdaptor.pvXML.IOData With {

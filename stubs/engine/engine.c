@@ -46,7 +46,8 @@ static const char *SCALE[] = {"AAA", "AA+", "AA", "AA-", "A+", "A", "A-", "BBB+"
     "BB+", "BB", "BB-", "B+", "B", "B-", "CCC+", "CCC", "CCC-", "CC+", "CC", "CC-", "C+", "C",
     "C-", "D"};
 #define NSCALE 26
-#define NROWS 18   /* rating scenario rows AAA..CCC, then MEAN */
+#define NROWS 17   /* rating scenario rows AAA..B-, CCC (the model's rating list), then MEAN */
+#define NOTCH(r) ((r) < 16 ? (r) : (r) + 1)
 #define NRR 7      /* rr3a rr2a rr1a rr3b rr2b rr1b rrbs */
 static const double STRESS[NRR] = {0.60, 0.68, 0.76, 0.84, 0.92, 0.96, 1.0};
 static const char *TYPES[] = {NULL, "corporate", "corpsme", "structured finance", "pf"};
@@ -391,7 +392,7 @@ static void compute(xmlNodePtr root, pcm_progress_cb cb, int sim, int pf) {
             for (int t = 0; t < done; t++) srt[t] = s == NRR ? dr[t] : lr[(long)t * NRR + s];
             for (int t = 0; t < done; t++) mean[s] += srt[t] / done;
             qsort(srt, done, sizeof *srt, cmpd);
-            for (int r = 0; r < NROWS; r++) q[s][r] = quant(srt, done, 1 - cumpd(r, wal));
+            for (int r = 0; r < NROWS; r++) q[s][r] = quant(srt, done, 1 - cumpd(NOTCH(r), wal));
         }
         for (int f = 0; f < 2; f++) {
             xmlNodePtr rm = section(root, RISK[f]);
@@ -400,18 +401,16 @@ static void compute(xmlNodePtr root, pcm_progress_cb cb, int sim, int pf) {
                 double rdr = f ? (Nf > 0) : r == NROWS ? mean[NRR] : q[NRR][r];
                 double rlr = f ? (Nf > 0 ? lf[s] / Nf : 0) : r == NROWS ? mean[s] : q[s][r];
                 xmlNodePtr o = el(rm, "RatScenOut");
-                an(o, "CI", r == NROWS ? 0 : 1 - cumpd(r, wal)); an(o, "RDR", rdr);
+                an(o, "CI", r == NROWS ? 0 : 1 - cumpd(NOTCH(r), wal)); an(o, "RDR", rdr);
                 an(o, "RLR", rlr); an(o, "RRR", rdr > 0 ? 1 - rlr / rdr : 0);
-                as(o, "Rat", r == NROWS ? "MEAN" : SCALE[r]);
+                as(o, "Rat", r == NROWS ? "MEAN" : SCALE[NOTCH(r)]);
             }
             an(el(rm, "Notional"), "v", f ? Nf : Np);
         }
         xmlNodePtr d = section(root, "OutDefaultTiming");
-        int top = 0;
-        for (int y = 1; y < 64; y++) if (tim[y] > 0) top = y;
-        for (int y = 1; y <= top; y++) pair(d, y, tim[y] / tsum);
+        for (int y = 1; tsum > 0 && y < 64; y++) pair(d, y, tim[y] / tsum);
         d = section(root, "OutDistributionDefaultNum");
-        top = 0;
+        int top = 0;
         for (int k = 0; k <= n; k++) if (nd[k]) top = k;
         for (int k = 0; done && k <= top; k++) pair(d, k, (double)nd[k] / done);
         d = section(root, "OutDistribution");
