@@ -32,7 +32,7 @@ Public Class SheetNames
     Private Const ABSStats As String = "ABS Stats"
     Private Const PFStats As String = "PF Stats"
     Private Const PortfolioStats As String = "Portfolio Stats"
-    Private Const SMEStructureAnalysis As String = "SME Structure Analysis"
+    Private Const SMEStructureAnalysis As String = "Structural Analysis"
     Private Const Cover As String = "Cover"
 
     Private Const InputDefaultRates As String = "In_DefaultRates"
