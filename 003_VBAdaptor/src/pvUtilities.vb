@@ -2390,11 +2390,16 @@ Public Module pvUtilities
 
         Dim getQuery As String = "MODEL_ID=" & strModelID
 
-        Dim url As String = "http://model-versions.example:3001/srvcdata/ModelCartVersion/SF_current?" & getQuery
+        ' The service's base address: the environment variable FPCM_VERSION_SERVICE when set.
+        Dim baseUrl As String = Environment.GetEnvironmentVariable("FPCM_VERSION_SERVICE")
+        If String.IsNullOrEmpty(baseUrl) Then baseUrl = "http://model-versions.example:3001"
+        Dim url As String = baseUrl & "/srvcdata/ModelCartVersion/SF_current?" & getQuery
         Dim request As System.Net.WebRequest = System.Net.HttpWebRequest.Create(url)
         ' 10-second timeout. The query string carries the model id, and the POST has no body.
         request.Timeout = 10000
         request.Method = "POST"
+        ' Content-Length 0 for the empty body: Mono sends none otherwise, and servers answer 411.
+        request.ContentLength = 0
         ' Sends the current Windows logon credentials.
         request.Credentials = System.Net.CredentialCache.DefaultNetworkCredentials
         request.Headers("dwbi-header") = "true"
