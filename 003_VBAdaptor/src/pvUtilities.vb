@@ -150,8 +150,8 @@ Public Module pvUtilities
   ''' <param name="_numCols"></param>
   ''' <returns></returns>
   ''' <remarks></remarks>
-  Public Function GetData(ByRef _wksh As Microsoft.Office.Interop.Excel.Worksheet, ByRef _startCell As Microsoft.Office.Interop.Excel.Range, _
-                           ByVal _numRows As Integer, ByVal _numCols As Integer, Optional ByVal _fixedSize As Boolean = True) As Object(,)
+  Private Function GetData(ByRef _wksh As Microsoft.Office.Interop.Excel.Worksheet, ByRef _startCell As Microsoft.Office.Interop.Excel.Range, _
+                           ByVal _numRows As Integer, ByVal _numCols As Integer, ByVal _fixedSize As Boolean) As Object(,)
     Dim endCell As Microsoft.Office.Interop.Excel.Range = Nothing
     Dim rngValues(,) As Object = Nothing
     Dim wksh As Microsoft.Office.Interop.Excel.Worksheet = Nothing
