@@ -19,7 +19,7 @@
  * - Portfolio: NumTrials trials of independent defaults (seeded); default and loss rates by rating
  *   scenario are the quantiles at confidence 1 - PD(rating, portfolio WAL). Assets more than 365
  *   days delinquent (SMEDeld, SMEDel months) count as foreclosed and are reported apart.
- * - FPCM_* take the assets whose AType is not "pf", FPCMPF_* those with "pf". CalculateStats runs
+ * - FPCM_* take every asset (the standard model runs all its types), FPCMPF_* those with "pf". CalculateStats runs
  *   no trials and writes no risk measures.
  * - Progress: 0..98 over the trials, 99 before the statistics, 100 at the end; a 0 from the
  *   callback stops the trials, and the statistics and output are still written.
@@ -341,7 +341,7 @@ static void compute(xmlNodePtr root, pcm_progress_cb cb, int sim, int pf) {
         if (strcmp((const char *)c->name, "Asst") || !kid(c, "Ain")) continue;
         sv(kid(c, "Ain"), "AType", a->type, sizeof a->type);
         for (char *q = a->type; *q; q++) *q = (char)tolower((unsigned char)*q);
-        if ((strcmp(a->type, "pf") == 0) != pf) continue;
+        if (pf && strcmp(a->type, "pf")) continue;
         a->asst = c;
         drop(c, "Aout"); drop(c, "AOstr");
         read_asset(a, kid(c, "Ain"), eval);
