@@ -1107,7 +1107,7 @@ Namespace Processes
         ''' <summary>
         ''' Raised on the UI side when the worker ends. SimulationFinish fires before any error is
         ''' reported. filenamesToLoad_ is reset to Nothing, which ProcessFilesToLoad treats as
-        ''' nothing to load.
+        ''' nothing to load, and batch mode ends, so the next run is a single one.
         ''' </summary>
         Protected Sub SimulationFinishedHandler(ByVal sender As Object, ByVal e As System.ComponentModel.RunWorkerCompletedEventArgs)
 
@@ -1117,6 +1117,7 @@ Namespace Processes
             If e.Error IsNot Nothing Then
                 HandleException(Me.GetType.ToString + " SimulationFinishedHandler: ", e.Error)
             End If
+            Mode.BatchRun = False
 
         End Sub
 
