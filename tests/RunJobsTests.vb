@@ -98,9 +98,19 @@ Public Class ProgramFixture
         Return CStr(Field(f, "msgbox_text"))
     End Function
 
+    ' The open forms, read while other threads open and close them.
+    Private Shared Function OpenForms() As List(Of Windows.Forms.Form)
+        Do
+            Try
+                Return Application.OpenForms.Cast(Of Windows.Forms.Form).ToList()
+            Catch ex As InvalidOperationException
+            End Try
+        Loop
+    End Function
+
     Private Sub Answer(state As Object)
-        Try
-            For Each f As Windows.Forms.Form In Application.OpenForms.Cast(Of Windows.Forms.Form).ToList()
+        SyncLock answered_
+            For Each f As Windows.Forms.Form In OpenForms()
                 If Not f.Visible OrElse answered_.Contains(f) Then Continue For
                 Dim act As Action(Of Windows.Forms.Form) = Nothing
                 SyncLock expected_
@@ -118,8 +128,7 @@ Public Class ProgramFixture
                     f.BeginInvoke(act, f)
                 End If
             Next
-        Catch ex As InvalidOperationException
-        End Try
+        End SyncLock
     End Sub
 
     Private Sub LabelChanged(sender As Object, e As EventArgs)
@@ -141,7 +150,7 @@ Public Class ProgramFixture
         If wait Then Assert.True(ended_.Wait(60000), "the run did not end")
         Ui(Sub()
            End Sub)
-        While Application.OpenForms.Cast(Of Windows.Forms.Form).Any(Function(f) MessageText(f) <> "")
+        While OpenForms().Any(Function(f) MessageText(f) <> "")
             Threading.Thread.Sleep(50)
         End While
     End Sub
@@ -149,11 +158,12 @@ Public Class ProgramFixture
     Public Sub Dispose() Implements IDisposable.Dispose
         timer_.Dispose()
         Ui(Sub() Form.Close())
+        Environment.SetEnvironmentVariable("FPCM_VERSION_SERVICE", Nothing)
     End Sub
 End Class
 
 Public Class RunJobsTests
-    Implements IClassFixture(Of ProgramFixture)
+    Implements IClassFixture(Of ProgramFixture), IDisposable
 
     Private ReadOnly m As ProgramFixture
     Private ReadOnly dir_ As String = Path.Combine(Path.GetTempPath(), "pcmjobs_" & Guid.NewGuid().ToString("N"))
@@ -165,6 +175,10 @@ Public Class RunJobsTests
         End SyncLock
         m.Labels.Clear()
         Directory.CreateDirectory(dir_)
+    End Sub
+
+    Public Sub Dispose() Implements IDisposable.Dispose
+        Directory.Delete(dir_, True)
     End Sub
 
     Private Function Cell(sheet As String, name As String, Optional row As Integer = 0, Optional col As Integer = 0) As Object
