@@ -24,11 +24,13 @@ Public Class ProgramFixture
         VBAdaptor.globalData.ValidationData.Instance.Destruct()
         timer_ = New Threading.Timer(AddressOf Answer, Nothing, 100, 100)
         Dim shown As New Threading.ManualResetEventSlim
+        WindowsFormsSynchronizationContext.AutoInstall = False
         Dim loop_ As New Threading.Thread(Sub()
-                                           Dim f As New GUI.pvModelChoice()
-                                           AddHandler f.Shown, Sub() shown.Set()
-                                           Application.Run(f)
-                                       End Sub)
+                                              Dim f As New GUI.pvModelChoice()
+                                              Threading.SynchronizationContext.SetSynchronizationContext(New OwnThread(f))
+                                              AddHandler f.Shown, Sub() shown.Set()
+                                              Application.Run(f)
+                                          End Sub)
         loop_.SetApartmentState(Threading.ApartmentState.STA)
         loop_.IsBackground = True
         loop_.Start()
@@ -50,6 +52,30 @@ Public Class ProgramFixture
         Click("Portfolio", "Example portfolios")
         Sheet("Simulation Parameters").Range("SimParamEvaluationDate").Offset(0, 1).Value = New Date(2024, 6, 30)
     End Sub
+
+    ' Mono's WindowsFormsSynchronizationContext posts to the thread that made the first one, in a
+    ' test run maybe another test's; the UI thread here posts to its own window, as the program's
+    ' one UI thread does, so a run's end comes back to it.
+    Private Class OwnThread
+        Inherits Threading.SynchronizationContext
+        Private ReadOnly window_ As Control
+
+        Public Sub New(window As Control)
+            window_ = window
+        End Sub
+
+        Public Overrides Sub Post(d As Threading.SendOrPostCallback, state As Object)
+            window_.BeginInvoke(d, state)
+        End Sub
+
+        Public Overrides Sub Send(d As Threading.SendOrPostCallback, state As Object)
+            window_.Invoke(d, state)
+        End Sub
+
+        Public Overrides Function CreateCopy() As Threading.SynchronizationContext
+            Return Me
+        End Function
+    End Class
 
     ' A private field (a WithEvents one by its backing field).
     Private Shared Function Field(o As Object, name As String) As Object
@@ -159,6 +185,7 @@ Public Class ProgramFixture
         timer_.Dispose()
         Ui(Sub() Form.Close())
         Environment.SetEnvironmentVariable("FPCM_VERSION_SERVICE", Nothing)
+        WindowsFormsSynchronizationContext.AutoInstall = True
     End Sub
 End Class
 
