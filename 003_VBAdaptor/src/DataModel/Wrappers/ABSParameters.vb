@@ -323,8 +323,8 @@ Namespace DataModel.Wrappers
                 If Not xmlInput.Correl.CTblCountry Is Nothing Then
                     For Each country As CEL In xmlInput.Correl.CTblCountry
                         ' Same rule as for regions: duplicate or missing country names in the XML
-                        ' make Add throw. Blank rows of the sheet written before are Nothing.
-                        If country IsNot Nothing Then countriesDictionaryABS.Add(country.s, country)
+                        ' make Add throw.
+                        countriesDictionaryABS.Add(country.s, country)
                     Next
                 End If
 

@@ -275,8 +275,8 @@ Namespace DataModel.Wrappers
                 If xmlInput.Correl.CTblCountry IsNot Nothing Then
                     For Each a As pvXML.CEL In xmlInput.Correl.CTblCountry
                         ' Same rule as for regions: duplicate or Nothing names in CTblCountry make
-                        ' Add throw. Blank rows of the sheet written before are Nothing.
-                        If a IsNot Nothing Then oDict1.Add(a.s, a)
+                        ' Add throw.
+                        oDict1.Add(a.s, a)
                     Next
                 End If
 
