@@ -2,32 +2,57 @@ Imports System.Reflection
 Imports System.Windows.Forms
 Imports Microsoft.Office.Interop
 
-' Answers the program's dialogs on this thread as a user would: the asset-type dialog with "Small
-' and Medium Sized Corporates" ticked, the ResiGlobal folder dialog with the given folder, and
-' message boxes with OK (their text kept).
+' Answers the program's dialogs as a user would, on whatever thread shows them: the asset-type
+' dialog with "Small and Medium Sized Corporates" ticked, the folder dialog with Folder, a file
+' dialog with FileName typed in, and message boxes with OK (their text kept in Shown).
 Public Class SmeDialogs
     Implements IDisposable
 
+    Public Folder As String
+    Public FileName As String
     Public ReadOnly Shown As New List(Of String)
-    Private ReadOnly timer_ As New Timer With {.Interval = 100}
+    Private ReadOnly answered_ As New HashSet(Of Form)
+    Private ReadOnly timer_ As Threading.Timer
 
     Public Sub New(folder As String)
+        Me.Folder = folder
+        timer_ = New Threading.Timer(AddressOf Look, Nothing, 100, 100)
+    End Sub
+
+    Private Sub Look(state As Object)
+        Try
+            For Each f As Form In Application.OpenForms.Cast(Of Form).ToArray()
+                SyncLock answered_
+                    If Not f.IsHandleCreated OrElse Not f.Visible OrElse Not answered_.Add(f) Then Continue For
+                End SyncLock
+                f.BeginInvoke(New MethodInvoker(Sub() Answer(f)))
+            Next
+        Catch ex As InvalidOperationException
+            ' the forms changed while being listed: looked at again on the next tick
+        End Try
+    End Sub
+
+    Private Sub Answer(f As Form)
         Dim flags = BindingFlags.NonPublic Or BindingFlags.Instance
-        AddHandler timer_.Tick, Sub()
-                                    For Each f As Form In Application.OpenForms.Cast(Of Form).ToList()
-                                        If TypeOf f Is VBAdaptor.AssetTypeSelect Then
-                                            CType(f.Controls("CheckBox_SMECorp"), CheckBox).Checked = True
-                                            CType(f.Controls("initialiseModel"), Button).PerformClick()
-                                        ElseIf f.GetType().Name = "DialogForm" Then
-                                            CType(f.GetType().GetField("owner", flags).GetValue(f), FolderBrowserDialog).SelectedPath = folder
-                                            f.DialogResult = DialogResult.OK
-                                        ElseIf f.GetType().Name = "MessageBoxForm" Then
-                                            Shown.Add(CStr(f.GetType().GetField("msgbox_text", flags).GetValue(f)))
-                                            f.DialogResult = DialogResult.OK
-                                        End If
-                                    Next
-                                End Sub
-        timer_.Start()
+        Dim field = Function(o As Object, name As String) o.GetType().GetField(name, flags).GetValue(o)
+        If TypeOf f Is VBAdaptor.AssetTypeSelect Then
+            CType(f.Controls("CheckBox_SMECorp"), CheckBox).Checked = True
+            CType(f.Controls("initialiseModel"), Button).PerformClick()
+        ElseIf f.GetType().Name = "MessageBoxForm" Then
+            SyncLock Shown
+                Shown.Add(CStr(field(f, "msgbox_text")))
+            End SyncLock
+            f.DialogResult = DialogResult.OK
+        ElseIf f.GetType().Name = "DialogForm" Then
+            Dim owner As Object = field(f, "owner")
+            If TypeOf owner Is FolderBrowserDialog Then
+                CType(owner, FolderBrowserDialog).SelectedPath = Folder
+                f.DialogResult = DialogResult.OK
+            Else
+                CType(GetType(FileDialog).GetField("fileNameComboBox", flags).GetValue(owner), ComboBox).Text = FileName
+                CType(GetType(FileDialog).GetField("openSaveButton", flags).GetValue(owner), Button).PerformClick()
+            End If
+        End If
     End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
@@ -36,7 +61,8 @@ Public Class SmeDialogs
 
 End Class
 
-' The model opened as Go opens it with SME ticked and the stand-in ResiGlobal folder chosen.
+'  The model opened as Go opens it with SME ticked and the stand-in ResiGlobal folder chosen; its
+' dialogs stay answered, messages kept.
 Public Class SmeModel
     Implements IDisposable
 
@@ -44,30 +70,39 @@ Public Class SmeModel
     Public Shared ReadOnly ResiFolder As String = Path.GetFullPath(Path.Combine(BinDir, "..", "..", "stubs", "ResiGlobal"))
     Public ReadOnly Xl As New Excel.Application
     Public ReadOnly App As VBAdaptor.pvApp
+    Public ReadOnly Dialogs As New SmeDialogs(ResiFolder)
     Public ReadOnly Messages As New List(Of String)
-    Public ReadOnly Shown As List(Of String)
+    Public ReadOnly OpeningMessages As List(Of String)
 
     Public Sub New()
-        Using answers As New SmeDialogs(ResiFolder)
-            App = New VBAdaptor.pvApp(VBAdaptor.PcmTypes.pvModels.STANDARD, Xl, BinDir, BinDir, Function(p) True)
-            Shown = answers.Shown
-        End Using
+        App = New VBAdaptor.pvApp(VBAdaptor.PcmTypes.pvModels.STANDARD, Xl, BinDir, BinDir, Function(p) True)
         AddHandler App.PassMessage, Sub(m, b) Messages.Add(m)
         App.InitialiseSimulation()
+        OpeningMessages = Messages.Concat(Dialogs.Shown).ToList()
     End Sub
 
-    Public ReadOnly Property Book As Excel.Workbook
-        Get
-            Return Xl.ActiveWorkbook
-        End Get
-    End Property
-
     Public Function Sheet(name As String) As Excel.Worksheet
-        Return CType(Book.Worksheets(name), Excel.Worksheet)
+        Return CType(Xl.ActiveWorkbook.Worksheets(name), Excel.Worksheet)
     End Function
+
+    ' Presses a toolbar button (popup Nothing for a top-level one) and waits for a run to end.
+    Public Sub Press(popup As String, caption As String)
+        Dim bar = Xl.CommandBars("GallemexPCMStandard.xls")
+        Dim controls = If(popup Is Nothing, bar.Controls, CType(bar.Controls(popup), Microsoft.Office.Core.CommandBarPopup).Controls)
+        Dim finished As Boolean = False
+        Dim onEnd As VBAdaptor.pvApp.SimulationEndEventEventHandler = Sub() finished = True
+        AddHandler App.SimulationEndEvent, onEnd
+        CType(controls(caption), Microsoft.Office.Core.CommandBarButton).Execute()
+        Do Until popup <> "Run" OrElse finished
+            Application.DoEvents()
+            Threading.Thread.Sleep(20)
+        Loop
+        RemoveHandler App.SimulationEndEvent, onEnd
+    End Sub
 
     Public Sub Dispose() Implements IDisposable.Dispose
         App.Dispose()
+        Dialogs.Dispose()
     End Sub
 
 End Class
@@ -79,20 +114,49 @@ Public Class SmeTests
 
     Public Sub New(m As SmeModel)
         model = m
+        model.Messages.Clear()
     End Sub
 
     ' Go with SME ticked and the stand-in folder: the SME sheets stay and Criteria_SME holds the
-    ' NACE codes and the ResiGlobal lists.
+    ' NACE codes and the ResiGlobal lists; the stand-in's versions are current.
     <Fact>
     Public Sub GoKeepsTheSmeSheetsAndFillsCriteriaSme()
-        Assert.Empty(model.Messages)
-        Assert.Empty(model.Shown)
+        Assert.Empty(model.OpeningMessages)
         For Each s In {"Corporate SME Portfolio", "SME Portfolio Generator", "Criteria_SME", "SME Ptfl Mapping", "Corp SME Stats"}
             Assert.NotNull(model.Sheet(s))
         Next
         Dim crit = model.Sheet("Criteria_SME")
         Assert.Equal("A01", crit.Range("statDataSMENACECodesStart").Offset(1, 0).Value)
         Assert.Equal("UKI - Greater London", crit.Range("statDataSMEMVDUKStart").Offset(1, 0).Value)
+    End Sub
+
+    ' The example SME portfolio validates and runs, its stats sheet fills, and it is saved and
+    ' loaded back.
+    <Fact>
+    Public Sub ExampleSmePortfolioValidatesRunsSavesAndLoads()
+        model.Sheet("Simulation Parameters").Range("SimParamEvaluationDate").Offset(0, 1).Value = New Date(2024, 6, 28)
+        model.Press("Portfolio", "Example portfolios")
+        model.Press(Nothing, "Validate")
+        model.Press("Run", "Run simulation")
+        Assert.Empty(model.Messages)
+        Dim stats = model.Sheet("Corp SME Stats")
+        Assert.True(CDbl(stats.Range("OutStatSMEPtflPropsStart").Offset(0, 1).Value) > 0)
+        Dim firstAsset = stats.Range("OutStatSMEAssetID").Offset(1, 0).Value
+        Assert.NotNull(firstAsset)
+
+        Dim ids = model.Sheet("Corporate SME Portfolio").Range("SMEAssetId")
+        Dim saved = Path.Combine(Path.GetTempPath(), "sme_" & Guid.NewGuid().ToString("N") & ".xml")
+        Try
+            model.Dialogs.FileName = saved
+            model.Press("Portfolio", "Save portfolio")
+            model.Press("Portfolio", "Clear portfolios")
+            Assert.Null(ids.Offset(1, 0).Value)
+            model.Press("Portfolio", "Load portfolio")
+            Assert.Empty(model.Messages)
+            Assert.Equal(firstAsset, ids.Offset(1, 0).Value)
+        Finally
+            File.Delete(saved)
+        End Try
     End Sub
 
 End Class
