@@ -61,8 +61,8 @@ Public Class SmeDialogs
 
 End Class
 
-'  The model opened as Go opens it with SME ticked and the stand-in ResiGlobal folder chosen; its
-' dialogs stay answered, messages kept.
+' The model opened as Go opens it with SME ticked and the stand-in ResiGlobal folder chosen, the
+' version service stand-in answering from its own table; dialogs stay answered, messages kept.
 Public Class SmeModel
     Implements IDisposable
 
@@ -73,8 +73,13 @@ Public Class SmeModel
     Public ReadOnly Dialogs As New SmeDialogs(ResiFolder)
     Public ReadOnly Messages As New List(Of String)
     Public ReadOnly OpeningMessages As List(Of String)
+    Private ReadOnly service_ As Diagnostics.Process = VersionCheckTests.StartService(Path.Combine(BinDir, "versions.tsv"))
+
+    Private ReadOnly scratch_ As String = Directory.CreateDirectory(Path.Combine(Path.GetTempPath(), "sme_" & Guid.NewGuid().ToString("N"))).FullName
 
     Public Sub New()
+        ' A run's scratch file (LocalApplicationData\xmlData.xml) in a folder of this model's own.
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", scratch_)
         App = New VBAdaptor.pvApp(VBAdaptor.PcmTypes.pvModels.STANDARD, Xl, BinDir, BinDir, Function(p) True)
         AddHandler App.PassMessage, Sub(m, b) Messages.Add(m)
         App.InitialiseSimulation()
@@ -103,6 +108,10 @@ Public Class SmeModel
     Public Sub Dispose() Implements IDisposable.Dispose
         App.Dispose()
         Dialogs.Dispose()
+        service_.Kill()
+        Environment.SetEnvironmentVariable("FPCM_VERSION_SERVICE", Nothing)
+        Environment.SetEnvironmentVariable("XDG_DATA_HOME", Nothing)
+        Directory.Delete(scratch_, True)
     End Sub
 
 End Class
@@ -127,6 +136,7 @@ Public Class SmeTests
         Next
         Dim crit = model.Sheet("Criteria_SME")
         Assert.Equal("A01", crit.Range("statDataSMENACECodesStart").Offset(1, 0).Value)
+        Assert.Equal("U99", crit.Range("statDataSMENACECodesStart").Offset(88, 0).Value)
         Assert.Equal("UKI - Greater London", crit.Range("statDataSMEMVDUKStart").Offset(1, 0).Value)
     End Sub
 
@@ -157,6 +167,33 @@ Public Class SmeTests
         Finally
             File.Delete(saved)
         End Try
+    End Sub
+
+    ' Structural analysis: the sheet's inputs (the defaults), the static assumptions loaded into
+    ' the assumption rows, and the surveillance framework's results written beside them.
+    <Fact>
+    Public Sub SurveillanceFrameworkWritesItsResultsOnStructuralAnalysis()
+        Dim sa = model.Sheet("Structural Analysis")
+        model.Press("Go to", "Structural Analysis")
+        model.Press("Defaults", "Reset defaults: this sheet")
+        Dim ir = sa.Range("SA_AssumptionsIR")
+        ir.Offset(1, 0).Value = Nothing
+        ir.Offset(18, 1).Value = Nothing
+        model.Press("SA tools", "Load SA assumptions")
+        Assert.Equal(0.05, CDbl(ir.Offset(1, 0).Value))
+        Assert.Equal(1.0, CDbl(ir.Offset(18, 1).Value))
+
+        model.Press("SA tools", "SME surveillance framework")
+        Assert.Empty(model.Messages)
+        ' First scenario: ((RDR 0.30 - defaulted 0.01) x (1 - cure 0.5 x tier 0.25) + 0.01) x (1 - losses
+        ' 0.01) + 0.01, the servicer having defaulted.
+        Assert.Equal(0.2711125, CDbl(ir.Offset(1, 7).Value), 10)
+        ' Notes: asset credit enhancement (risky assets + reserve - notes so far) / risky assets,
+        ' best passes, and recovery estimates in steps of 0.05.
+        Dim ce = sa.Range("SA_AssetCE")
+        Assert.Equal({0.22, 0.1, 0.02}, {1, 2, 3}.Select(Function(i) Math.Round(CDbl(ce.Offset(i, 0).Value), 10)))
+        Assert.Equal({"AAA", "BBB+", "CCC"}, {1, 2, 3}.Select(Function(i) CStr(ce.Offset(i, 1).Value)))
+        Assert.Equal({1.0, 1.0, 0.65}, {1, 2, 3}.Select(Function(i) Math.Round(CDbl(ce.Offset(i, 3).Value), 10)))
     End Sub
 
 End Class

@@ -9,18 +9,24 @@ Public Class VersionCheckTests
 
     Private ReadOnly table As String = Path.GetTempFileName()
     Private ReadOnly service As Process
-    Private ReadOnly port As Integer
 
     Public Sub New()
+        service = StartService(table)
+    End Sub
+
+    ' Starts the stand-in on a free 127.0.0.1 port with the given versions file and points the
+    ' program at it.
+    Public Shared Function StartService(table As String) As Process
         Dim probe As New TcpListener(IPAddress.Loopback, 0)
         probe.Start()
-        port = CType(probe.LocalEndpoint, IPEndPoint).Port
+        Dim port As Integer = CType(probe.LocalEndpoint, IPEndPoint).Port
         probe.Stop()
         Dim exe As String = Path.Combine(AppDomain.CurrentDomain.BaseDirectory, "VersionService.exe")
-        service = Process.Start(New ProcessStartInfo(exe, port & " """ & table & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
-        service.StandardOutput.ReadLine() ' the stand-in prints a line once it listens
+        Dim started As Process = Process.Start(New ProcessStartInfo(exe, port & " """ & table & """") With {.UseShellExecute = False, .RedirectStandardOutput = True})
+        started.StandardOutput.ReadLine() ' the stand-in prints a line once it listens
         Environment.SetEnvironmentVariable("FPCM_VERSION_SERVICE", "http://127.0.0.1:" & port)
-    End Sub
+        Return started
+    End Function
 
     Public Sub Dispose() Implements IDisposable.Dispose
         If Not service.HasExited Then service.Kill()
