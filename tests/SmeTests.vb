@@ -196,4 +196,29 @@ Public Class SmeTests
         Assert.Equal({1.0, 1.0, 0.65}, {1, 2, 3}.Select(Function(i) Math.Round(CDbl(ce.Offset(i, 3).Value), 10)))
     End Sub
 
+    ' ResiViewer on the stand-in's config folder: a new workbook with the countries and the UK
+    ' assumptions listed, and one sheet per country table (rows by region, columns by rating or
+    ' region).
+    <Fact>
+    Public Sub ResiViewerPrintsTheCountriesAndTables()
+        Using viewer As New VBAdaptor.ResiViewer(Path.Combine(SmeModel.ResiFolder, "ResiGlobal", "xml"))
+            Dim book = CType(GetType(VBAdaptor.ResiViewer).GetProperty("_xlwkb", BindingFlags.NonPublic Or BindingFlags.Instance).GetValue(viewer), Excel.Workbook)
+            viewer.PrintCountries()
+            viewer.PrintAssumptionsList()
+            Dim first = CType(book.Worksheets(1), Excel.Worksheet)
+            Assert.Equal({"BEE", "ESE", "FRE", "GEE", "GRE", "IEE", "ITE", "NLE", "PTE", "UKB", "UK", "NED", "ESP", "ITA", "IRL", "POR"},
+                         Enumerable.Range(1, 16).Select(Function(i) CStr(first.Range("C1").Offset(i, 0).Value)))
+            Assert.Equal({"aMVDTable", "aIndexTable", Nothing}, Enumerable.Range(1, 3).Select(Function(i) CStr(first.Range("A1").Offset(i, 0).Value)))
+
+            viewer.PrintTables()
+            Assert.Equal(13, book.Worksheets.Count)
+            Dim mvd = CType(book.Worksheets("UK_aMVDTable"), Excel.Worksheet)
+            Assert.Equal({"AAA", "AA", "A"}, Enumerable.Range(1, 3).Select(Function(i) CStr(mvd.Range("A1").Offset(0, i).Value)))
+            Assert.Equal({"London", "Rest of United Kingdom"}, Enumerable.Range(1, 2).Select(Function(i) CStr(mvd.Range("A1").Offset(i, 0).Value)))
+            Assert.Equal({0.55, 0.5, 0.45, 0.45, 0.4, 0.35}, {1, 2}.SelectMany(Function(r) {1, 2, 3}.Select(Function(c) CDbl(mvd.Range("A1").Offset(r, c).Value))))
+            Dim index = CType(book.Worksheets("POR_aIndexTable"), Excel.Worksheet)
+            Assert.Equal({1.0, 0.63, 0.63, 1.0}, {1, 2}.SelectMany(Function(r) {1, 2}.Select(Function(c) CDbl(index.Range("A1").Offset(r, c).Value))))
+        End Using
+    End Sub
+
 End Class
