@@ -218,7 +218,32 @@ Public Class SmeTests
             Assert.Equal({0.55, 0.5, 0.45, 0.45, 0.4, 0.35}, {1, 2}.SelectMany(Function(r) {1, 2, 3}.Select(Function(c) CDbl(mvd.Range("A1").Offset(r, c).Value))))
             Dim index = CType(book.Worksheets("POR_aIndexTable"), Excel.Worksheet)
             Assert.Equal({1.0, 0.63, 0.63, 1.0}, {1, 2}.SelectMany(Function(r) {1, 2}.Select(Function(c) CDbl(index.Range("A1").Offset(r, c).Value))))
+
+            ' PrintCSVCountries writes the countries to aResults.csv in the working folder, opens it in
+            ' Notepad and deletes it once Notepad is closed: read while Notepad shows it, then closed.
+            Dim csv = Path.Combine(Directory.GetCurrentDirectory(), "aResults.csv")
+            Dim printing = Threading.Tasks.Task.Run(Sub() viewer.PrintCSVCountries())
+            Dim notepad As Diagnostics.Process = Nothing
+            Do While notepad Is Nothing AndAlso Not printing.IsCompleted
+                Threading.Thread.Sleep(50)
+                notepad = Diagnostics.Process.GetProcesses().FirstOrDefault(Function(p) ShowsInNotepad(p.Id, csv))
+            Loop
+            Dim shown = File.ReadAllLines(csv)
+            notepad.Kill()
+            printing.Wait()
+            Assert.Equal(Enumerable.Range(1, 16).Select(Function(i) CStr(first.Range("C1").Offset(i, 0).Value)), shown)
+            Assert.False(File.Exists(csv))
         End Using
     End Sub
+
+    ' Whether process id is Notepad (the stand-in, run by mono) showing file.
+    Private Shared Function ShowsInNotepad(id As Integer, file As String) As Boolean
+        Try
+            Dim args = IO.File.ReadAllText("/proc/" & id & "/cmdline").Split(vbNullChar(0))
+            Return args.Any(Function(a) a.EndsWith("notepad.exe")) AndAlso args.Any(Function(a) a.Replace("\", "/") = file)
+        Catch ex As IOException
+            Return False
+        End Try
+    End Function
 
 End Class
