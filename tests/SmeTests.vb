@@ -159,8 +159,7 @@ Public Class SmeTests
         Try
             model.Dialogs.FileName = saved
             model.Press("Portfolio", "Save portfolio")
-            model.Press("Portfolio", "Clear portfolios")
-            Assert.Null(ids.Offset(1, 0).Value)
+            ids.Offset(1, 0).Value = "edited after saving"
             model.Press("Portfolio", "Load portfolio")
             Assert.Empty(model.Messages)
             Assert.Equal(firstAsset, ids.Offset(1, 0).Value)
@@ -245,5 +244,22 @@ Public Class SmeTests
             Return False
         End Try
     End Function
+
+End Class
+
+Public Class SmeWrongFolderTests
+
+    ' Go with SME ticked and a folder that is no ResiGlobal install: the code's message, and Go
+    ' stays enabled for another try.
+    <Fact>
+    Public Sub WrongFolderGivesTheMessageAndLeavesGoEnabled()
+        Using dialogs As New SmeDialogs(Path.GetTempPath()), window As New GUI.pvModelChoice()
+            window.Show()
+            CType(window.Controls("initialiseModel"), Button).PerformClick()
+            Assert.Contains(dialogs.Shown, Function(m) m.StartsWith("A valid path to the ResiGlobal Model is required to open the Small and Medium Sized Corporates Module."))
+            Assert.True(window.Controls("initialiseModel").Enabled)
+            Assert.False(window.Controls("modelChoice1").Enabled)
+        End Using
+    End Sub
 
 End Class
