@@ -1004,6 +1004,29 @@ Public Module pvUtilities
   End Function
 
   ''' <summary>
+  ''' Checks a portfolio sheet's result columns, whose area names are _prefix and a column name: the
+  ''' final and zero recovery ratings are listed ratings, PDs and recovery rates lie between 0 and 1,
+  ''' the weighted average life and the expected loss are not negative. Blank cells (no run yet) pass.
+  ''' </summary>
+  Public Sub ValidateAssetOutputsHelper(ByRef _data As Object(,), ByVal _areas As Dictionary(Of String, CoordinatePair), ByVal _prefix As String, ByVal _numAssets As Integer, ByRef _badCoords As Collection)
+    For Each area As KeyValuePair(Of String, CoordinatePair) In _areas
+      Dim c As Integer = area.Value.TopLeft.Col
+      For ast As Integer = 0 To _numAssets - 1
+        Dim r As Integer = area.Value.TopLeft.Row + ast
+        Dim coord As New XlCoordinate(r, c)
+        Select Case Mid(area.Key, _prefix.Length + 1)
+          Case "FinalRatingStringOut", "ZeroRRRatingOut"
+            BadPortfolioStringInput(_data(r, c), coord, globalData.ValidationData.Instance.GetFitchRatingsList, True, _badCoords)
+          Case "OneYearPDOut", "WALPDOut", "TenYearPDOut", "BaseCaseRROut", "AAARROut", "AARROut", "ARROut", "BBBRROut", "BBRROut", "BRROut"
+            BadPortfolioNumericInput(_data(r, c), coord, _badCoords, True, 0, 1)
+          Case "WeightedAverageMaturityOut", "ExpectedLoss" : BadPortfolioNumericInput(_data(r, c), coord, _badCoords, True, 0)
+          Case "DPAdustmentOut" : BadPortfolioNumericInput(_data(r, c), coord, _badCoords, True)
+        End Select
+      Next
+    Next
+  End Sub
+
+  ''' <summary>
   ''' Checks column _n of a correlation table: on every row whose name (column 0) is filled the value
   ''' must be a number strictly between -1 and 1 and not 0. Bad cells go into _badCells.
   ''' </summary>

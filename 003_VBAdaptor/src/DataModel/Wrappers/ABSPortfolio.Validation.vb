@@ -62,22 +62,7 @@ Namespace DataModel.Wrappers
             ''' are not negative. Blank cells (no run yet) pass.
             ''' </summary>
             Private Sub ValidateAssetOutputs(ByRef _data As Object(,), ByRef _badCoords As Collection)
-                Dim _fitch As List(Of String) = globalData.ValidationData.Instance().GetFitchRatingsList()
-                Dim _nAss As Integer = NumberAssets()
-                For Each _area As KeyValuePair(Of String, PcmTypes.CoordinatePair) In InnerBlocksPresentHelper(coords_, 0)
-                    Dim c As Integer = _area.Value.TopLeft.Col
-                    For _ast As Integer = 0 To _nAss - 1
-                        Dim r As Integer = _area.Value.TopLeft.Row + _ast
-                        Dim _xlc As New PcmTypes.XlCoordinate(r, c)
-                        Select Case _area.Key
-                            Case "ABSFinalRatingStringOut", "ABSZeroRRRatingOut" : BadPortfolioStringInput(_data(r, c), _xlc, _fitch, True, _badCoords)
-                            Case "ABSOneYearPDOut", "ABSWALPDOut", "ABSBaseCaseRROut", "ABSAAARROut", "ABSAARROut", "ABSARROut", "ABSBBBRROut", "ABSBBRROut", "ABSBRROut"
-                                BadPortfolioNumericInput(_data(r, c), _xlc, _badCoords, True, 0, 1)
-                            Case "ABSWeightedAverageMaturityOut", "ABSExpectedLoss" : BadPortfolioNumericInput(_data(r, c), _xlc, _badCoords, True, 0)
-                            Case "ABSDPAdustmentOut" : BadPortfolioNumericInput(_data(r, c), _xlc, _badCoords, True)
-                        End Select
-                    Next
-                Next
+                pvUtilities.ValidateAssetOutputsHelper(_data, InnerBlocksPresentHelper(coords_, 0), "ABS", NumberAssets(), _badCoords)
             End Sub
 
         End Class

@@ -52,24 +52,7 @@ Partial Public Module CorporatePortfolio
         ''' cells (no run yet) pass.
         ''' </summary>
         Private Sub ValidateAssetOutputs(ByRef _data As Object(,), ByRef _badCoords As Collection)
-            Dim numAssets As Integer = NumberAssets()
-            For Each area As KeyValuePair(Of String, PCMTypes.CoordinatePair) In InnerBlocksPresentHelper(coords_, 0)
-                Dim c As Integer = area.Value.TopLeft.Col
-                For ast As Integer = 0 To numAssets - 1
-                    Dim r As Integer = area.Value.TopLeft.Row + ast
-                    Dim coord As New PCMTypes.XlCoordinate(r, c)
-                    Select Case area.Key
-                        Case "CorpFinalRatingStringOut"
-                            pvUtilities.BadPortfolioStringInput(_data(r, c), coord, globalData.ValidationData.Instance.GetFitchRatingsList, True, _badCoords)
-                        Case "CorpOneYearPDOut", "CorpWALPDOut", "CorpBaseCaseRROut", "CorpAAARROut", "CorpAARROut", "CorpARROut", "CorpBBBRROut", "CorpBBRROut", "CorpBRROut"
-                            pvUtilities.BadPortfolioNumericInput(_data(r, c), coord, _badCoords, True, 0, 1)
-                        Case "CorpWeightedAverageMaturityOut", "CorpExpectedLoss"
-                            pvUtilities.BadPortfolioNumericInput(_data(r, c), coord, _badCoords, True, 0)
-                        Case "CorpDPAdustmentOut"
-                            pvUtilities.BadPortfolioNumericInput(_data(r, c), coord, _badCoords, True)
-                    End Select
-                Next
-            Next
+            pvUtilities.ValidateAssetOutputsHelper(_data, InnerBlocksPresentHelper(coords_, 0), "Corp", NumberAssets(), _badCoords)
         End Sub
 
         ''' <summary>

@@ -71,22 +71,7 @@ Namespace DataModel.Wrappers
             ''' <param name="_data">data to validate</param>
             ''' <param name="_badCoords">bad locations</param>
             Private Sub ValidateAssetOutputs(ByRef _data(,) As Object, ByRef _badCoords As Collection)
-                Dim numAssets As Integer = Me.NumberAssets
-                For Each area As KeyValuePair(Of String, PcmTypes.CoordinatePair) In Me.InnerBlocksPresentHelper(Me.coords_, 0)
-                    Dim c As Integer = area.Value.TopLeft.Col
-                    For ast As Integer = 0 To numAssets - 1
-                        Dim r As Integer = area.Value.TopLeft.Row + ast
-                        Dim coord As New PcmTypes.XlCoordinate(r, c)
-                        Select Case area.Key
-                            Case "PFFinalRatingStringOut"
-                                BadPortfolioStringInput(_data(r, c), coord, globalData.ValidationData.Instance.GetFitchRatingsList, True, _badCoords)
-                            Case "PFOneYearPDOut", "PFWALPDOut", "PFBaseCaseRROut", "PFAAARROut", "PFAARROut", "PFARROut", "PFBBBRROut", "PFBBRROut", "PFBRROut"
-                                BadPortfolioNumericInput(_data(r, c), coord, _badCoords, True, 0, 1)
-                            Case "PFWeightedAverageMaturityOut", "PFExpectedLoss" : BadPortfolioNumericInput(_data(r, c), coord, _badCoords, True, 0)
-                            Case "PFDPAdustmentOut" : BadPortfolioNumericInput(_data(r, c), coord, _badCoords, True)
-                        End Select
-                    Next
-                Next
+                pvUtilities.ValidateAssetOutputsHelper(_data, InnerBlocksPresentHelper(coords_, 0), "PF", NumberAssets(), _badCoords)
             End Sub
 
         End Class

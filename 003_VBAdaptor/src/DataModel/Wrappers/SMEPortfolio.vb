@@ -1720,20 +1720,7 @@ Public Module SMEPortfolio
         ''' average life and the expected loss are not negative. Blank cells (no run yet) pass.
         ''' </summary>
         Private Sub ValidateAssetOutputs(ByRef _data As Object(,), ByRef _badCoords As Collection)
-            Dim numAssets As Integer = NumberAssets()
-            For Each area As KeyValuePair(Of String, CoordinatePair) In InnerBlocksPresentHelper(coords_, 0)
-                Dim c As Integer = area.Value.TopLeft.Col
-                For ast As Integer = 0 To numAssets - 1
-                    Dim r As Integer = area.Value.TopLeft.Row + ast
-                    Dim coord As New XlCoordinate(r, c)
-                    Select Case area.Key
-                        Case "SMEOneYearPDOut", "SMEWALPDOut", "SMETenYearPDOut", "SMEBaseCaseRROut", "SMEAAARROut", "SMEAARROut", "SMEARROut", "SMEBBBRROut", "SMEBBRROut", "SMEBRROut"
-                            pvUtilities.BadPortfolioNumericInput(_data(r, c), coord, _badCoords, True, 0, 1)
-                        Case "SMEWeightedAverageMaturityOut", "SMEExpectedLoss" : pvUtilities.BadPortfolioNumericInput(_data(r, c), coord, _badCoords, True, 0)
-                        Case "SMEDPAdustmentOut" : pvUtilities.BadPortfolioNumericInput(_data(r, c), coord, _badCoords, True)
-                    End Select
-                Next
-            Next
+            pvUtilities.ValidateAssetOutputsHelper(_data, InnerBlocksPresentHelper(coords_, 0), "SME", NumberAssets(), _badCoords)
         End Sub
 
         ''' <summary>
