@@ -151,6 +151,9 @@ Public Class SmeTests
         Assert.Empty(model.Messages)
         Dim stats = model.Sheet("Corp SME Stats")
         Assert.True(CDbl(stats.Range("OutStatSMEPtflPropsStart").Offset(0, 1).Value) > 0)
+        ' Portfolio Stats' SME notional row holds the SME stats' total (that sheet is read first).
+        Dim all = model.Sheet("Portfolio Stats").Range("OutStatALLPtflPropsStart")
+        Assert.Equal({"SME notional", stats.Range("OutStatSMEPtflPropsStart").Offset(0, 1).Value}, {all.Offset(3, 0).Value, all.Offset(3, 1).Value})
         Dim firstAsset = stats.Range("OutStatSMEAssetID").Offset(1, 0).Value
         Assert.NotNull(firstAsset)
 
