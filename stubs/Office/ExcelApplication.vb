@@ -125,7 +125,7 @@ Namespace Microsoft.Office.Interop.Excel
       Set(value As Boolean)
         visible_ = value
         If value AndAlso window_ Is Nothing Then
-          If System.Windows.Forms.Application.MessageLoop Then
+          If HasMessageLoop() Then
             window_ = New ExcelWindow(Me)
           Else
             Dim ready As New ManualResetEvent(False)

@@ -130,12 +130,14 @@ Namespace Microsoft.Office.Interop.Excel
     ''' <summary>Sizes the grid to the used range (from A1), hides hidden rows and columns, follows the selection.</summary>
     Private Sub ShowSheet()
       If sheet_ Is Nothing Then
-        grid_.RowCount = 0
+        grid_.Rows.Clear()
         grid_.ColumnCount = 0
         Return
       End If
       Dim used As Area = sheet_.UsedArea()
       Dim cols As Integer = Math.Max(used.C2, sheet_.Selection.C1), rows As Integer = Math.Max(used.R2, sheet_.Selection.R1)
+      ' Mono drops rows, and columns from each row, one at a time: a long sheet's rows go at once
+      If grid_.RowCount > rows OrElse grid_.ColumnCount <> cols Then grid_.Rows.Clear()
       If grid_.ColumnCount <> cols Then
         grid_.ColumnCount = cols
         For c As Integer = 0 To cols - 1

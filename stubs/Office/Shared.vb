@@ -1,5 +1,5 @@
 ' Stand-in for Office: helpers shared by the Excel and Word stand-ins (errors, copied cells,
-' cell references, STA threads for dialogs).
+' cell references, STA threads for dialogs, the caller's message loop).
 Imports System.Runtime.InteropServices
 Imports System.Text.RegularExpressions
 Imports System.Threading
@@ -82,6 +82,20 @@ Friend Module OfficeShared
   Friend Function QuoteSheet(name As String) As String
     If Regex.IsMatch(name, "^[A-Za-z_][A-Za-z0-9_.]*$") Then Return name
     Return "'" & name.Replace("'", "''") & "'"
+  End Function
+
+  ''' <summary>
+  ''' True when this thread runs a message loop: a shown window lives on it. (Mono's
+  ''' Application.MessageLoop answers False inside a running loop.)
+  ''' </summary>
+  Friend Function HasMessageLoop() As Boolean
+    Do
+      Try
+        Return System.Windows.Forms.Application.OpenForms.Cast(Of System.Windows.Forms.Form)().Any(Function(f) f.Visible AndAlso Not f.InvokeRequired)
+      Catch ex As InvalidOperationException
+        ' another thread opened or closed a window meanwhile
+      End Try
+    Loop
   End Function
 
   ''' <summary>Runs f on an STA thread (the calling one if it is STA), as WinForms dialogs need.</summary>

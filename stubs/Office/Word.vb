@@ -73,7 +73,7 @@ Namespace Microsoft.Office.Interop.Word
                                  window_ = New DocumentWindow(doc)
                                  window_.Show()
                                End Sub
-          If System.Windows.Forms.Application.MessageLoop Then
+          If HasMessageLoop() Then
             show()
           Else
             Dim th As New Threading.Thread(Sub()
