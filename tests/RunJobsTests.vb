@@ -233,6 +233,7 @@ Public Class RunJobsTests
         Assert.Contains("Simulating [ 98% ]", m.Labels)
         Assert.Contains("Calculating statistics...", m.Labels)
 
+        Assert.False(String.IsNullOrEmpty(CStr(Cell("Simulation Summary", "SimSumTimeStamp"))))
         Dim aaa = RiskMeasure(0), mean = RiskMeasure(17)
         Assert.Equal({"AAA", "CCC", "MEAN"}, {aaa(0), RiskMeasure(16)(0), mean(0)})
         Assert.True(CDbl(mean(2)) > 0 AndAlso CDbl(mean(4)) > 0 AndAlso CDbl(aaa(2)) > CDbl(mean(2)))

@@ -21,6 +21,8 @@
  *   days delinquent (SMEDeld, SMEDel months) count as foreclosed and are reported apart.
  * - FPCM_* take every asset (the standard model runs all its types), FPCMPF_* those with "pf". CalculateStats runs
  *   no trials and writes no risk measures.
+ * - Each run and statistics call stamps Para/TimeStamp with the local date and time it ran and
+ *   Para/ModelVersion with this stand-in's own version (STANDIN_VERSION), not the model's.
  * - Progress: 0..98 over the trials, 99 before the statistics, 100 at the end; a 0 from the
  *   callback stops the trials, and the statistics and output are still written.
  * Numbers are written in the C locale, fixed-point; integers without decimals. */
@@ -41,6 +43,7 @@
 #include <libxml/tree.h>
 
 typedef int (*pcm_progress_cb)(int pct);
+#define STANDIN_VERSION "engine stand-in 1.0"
 
 static const char *SCALE[] = {"AAA", "AA+", "AA", "AA-", "A+", "A", "A-", "BBB+", "BBB", "BBB-",
     "BB+", "BB", "BB-", "B+", "B", "B-", "CCC+", "CCC", "CCC-", "CC+", "CC", "CC-", "C+", "C",
@@ -145,6 +148,7 @@ static xmlNodePtr el(xmlNodePtr p, const char *name) { return xmlNewChild(p, NUL
 static void as(xmlNodePtr n, const char *a, const char *s) { xmlNewProp(n, BAD_CAST a, BAD_CAST s); }
 static void an(xmlNodePtr n, const char *a, double x) { char b[48]; as(n, a, fx(x, b)); }
 static void ai(xmlNodePtr n, const char *a, long i) { char b[32]; snprintf(b, sizeof b, "%ld", i); as(n, a, b); }
+static void setv(xmlNodePtr p, const char *name, const char *s) { xmlNodePtr k = kid(p, name); xmlSetProp(k ? k : el(p, name), BAD_CAST "v", BAD_CAST s); }
 static void pair(xmlNodePtr p, int i, double v) { xmlNodePtr n = el(p, "Pair"); ai(n, "i", i); an(n, "v", v); }
 static void sis(xmlNodePtr p, const char *s, double v) { xmlNodePtr n = el(p, "SISPair"); as(n, "s", s); an(n, "v", v); }
 
@@ -333,6 +337,13 @@ static void compute(xmlNodePtr root, pcm_progress_cb cb, int sim, int pf) {
     double eval = years(para, "EvalDateCDO", 1970 + time(NULL) / 31557600.0);
     int T = (int)dv(para, "NumTrials", 10000), n = 0, na = 0;
     if (T <= 0) T = 10000;
+    if (para) {
+        char ts[32];
+        time_t now = time(NULL);
+        strftime(ts, sizeof ts, "%Y-%m-%d %H:%M:%S", localtime(&now));
+        setv(para, "TimeStamp", ts);
+        setv(para, "ModelVersion", STANDIN_VERSION);
+    }
     load_pd();
     for (xmlNodePtr c = ptfl ? ptfl->children : NULL; c; c = c->next) na += !strcmp((const char *)c->name, "Asst");
     Asset *A = calloc(na + 1, sizeof *A), **g = calloc(na + 1, sizeof *g);
