@@ -57,13 +57,14 @@ Public Class PCM
         End If
 
         Dim fitchWasRun As Boolean
+        Dim currDir As String = Nothing
         Try
 
             logOut_.WriteLine(vbNewLine + "Input file: " + xmlInputFileName)
             logOut_.WriteLine(xmlInputFileName)
             logOut_.WriteLine("Run started: " + Now.TimeOfDay.ToString())
 
-            Dim currDir As String = Directory.GetCurrentDirectory()
+            currDir = Directory.GetCurrentDirectory()
             ' The native library is found by the DLL search, which includes the current directory.
             ' That directory is process-wide, so the caller's one is saved first.
             Directory.SetCurrentDirectory(dllFilePath)
@@ -82,6 +83,9 @@ Public Class PCM
         Catch ex As Exception
             logOut_.WriteLine("EXCEPTION run: " + ex.Message)
             logOut_.WriteLine(vbNewLine + "Disposing: " + Now.TimeOfDay.ToString())
+            If currDir IsNot Nothing Then
+                Directory.SetCurrentDirectory(currDir)
+            End If
             ' Any failure disposes the instance, so every later call on it throws
             ' ObjectDisposedException and the caller must create a new one.
             Dispose(True)
@@ -99,13 +103,14 @@ Public Class PCM
         End If
 
         Dim fitchWasRun As Boolean
+        Dim currDir As String = Nothing
         Try
 
             logOut_.WriteLine(vbNewLine + "Input file: " + xmlInputFileName)
             logOut_.WriteLine(xmlInputFileName)
             logOut_.WriteLine("Run started: " + Now.TimeOfDay.ToString())
 
-            Dim currDir As String = Directory.GetCurrentDirectory()
+            currDir = Directory.GetCurrentDirectory()
 
             Directory.SetCurrentDirectory(dllFilePath)
 
@@ -125,6 +130,9 @@ Public Class PCM
         Catch ex As Exception
             logOut_.WriteLine("EXCEPTION run: " + ex.Message)
             logOut_.WriteLine(vbNewLine + "Disposing: " + Now.TimeOfDay.ToString())
+            If currDir IsNot Nothing Then
+                Directory.SetCurrentDirectory(currDir)
+            End If
             Dispose(True)
             Return False
         End Try
