@@ -1,7 +1,8 @@
 Public Class GuiProgressTests
 
     ' The progress callback the window hands to pvApp: a percentage below 99, then the statistics
-    ' step from 99 on; once a run is cancelled it answers False and leaves the label alone.
+    ' step from 99 on; once a run is cancelled it answers False and leaves the label alone, until the
+    ' next run starts.
     <Fact>
     Public Sub ProgressLabelsAndCancel()
         Using form As New GUI.pvModelChoice()
@@ -18,6 +19,9 @@ Public Class GuiProgressTests
             GetType(GUI.pvModelChoice).GetField("runCancelled_", flags).SetValue(form, True)
             Assert.False(increment(100))
             Assert.Equal("Calculating statistics...", label.Text)
+            ' The next run starts uncancelled, also when the cancel came after the last run ended.
+            GetType(GUI.pvModelChoice).GetMethod("SimulationStart", flags).Invoke(form, New Object() {""})
+            Assert.True(increment(10))
         End Using
     End Sub
 

@@ -120,6 +120,7 @@ Public Class pvModelChoice
     Private Sub SimulationStart(ByVal _dealName As String) Handles m_pvApp.SimulationStartEvent
         ' An empty name keeps the prefix from any earlier run.
         If _dealName <> "" Then dealName_ = _dealName + ": "
+        runCancelled_ = False
         enableControls({MyControls.Cancel})
         UpdateControls()
         With pBarWrapper_
@@ -179,6 +180,7 @@ Public Class pvModelChoice
                 m_xlApp.Visible = False
                 Select Case m_modelChoice
                     Case PcmTypes.pvModels.STANDARD, PcmTypes.pvModels.PF
+                        If Not m_pvApp Is Nothing Then m_pvApp.Dispose()
                         m_pvApp = New pvApp(m_modelChoice, m_xlApp, m_baseDir, modelFileDir, AddressOf IncrementProgress)
                     Case Else
                         ShowMessage("Not implemented", MessageBoxButtons.OKCancel)
