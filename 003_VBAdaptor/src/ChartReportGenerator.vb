@@ -64,7 +64,7 @@ Partial Public Class ChartReportGenerator
             chrtRngX = wks.Range(wks.Range(WALRRRngNm).Address.Substring(1, 2) & (wks.Range(WALRRRngNm).Row + 1).ToString, wks.Range(WALRRRngNm).Address.Substring(1, 2) & rngEnd.ToString)
             chrtRngYColname = pvUtilities.GetExcelColumnName(wks.Range(WALRRRngNm).Column + 1)
 
-            chrtRngY = wks.Range(chrtRngYColname & (wks.Range(WALRRRngNm).Row + 1).ToString, chrtRngYColname & (wks.Range(WALRRRngNm).Row + rngEnd).ToString)
+            chrtRngY = wks.Range(chrtRngYColname & (wks.Range(WALRRRngNm).Row + 1).ToString, chrtRngYColname & rngEnd.ToString)
 
             chartGenerator(wks, chrtRngX, chrtRngY, chrtNm, chrtLeft, chrtTop, chrtWidth)
         Catch ex As Exception
@@ -84,7 +84,7 @@ Partial Public Class ChartReportGenerator
         Try
             chrtRngX = wks.Range(wks.Range(BaseRRRngNm).Address.Substring(1, 2) & (wks.Range(BaseRRRngNm).Row + 1).ToString, wks.Range(BaseRRRngNm).Address.Substring(1, 2) & rngEnd.ToString)
             chrtRngYColname = pvUtilities.GetExcelColumnName(wks.Range(BaseRRRngNm).Column + 1)
-            chrtRngY = wks.Range(chrtRngYColname & (wks.Range(BaseRRRngNm).Row + 1).ToString, chrtRngYColname & (wks.Range(BaseRRRngNm).Row + rngEnd).ToString)
+            chrtRngY = wks.Range(chrtRngYColname & (wks.Range(BaseRRRngNm).Row + 1).ToString, chrtRngYColname & rngEnd.ToString)
             chartGenerator(wks, chrtRngX, chrtRngY, chrtNm, chrtLeft, chrtTop, chrtWidth)
 
         Catch ex As Exception
@@ -103,7 +103,7 @@ Partial Public Class ChartReportGenerator
         Try
             chrtRngX = wks.Range(wks.Range(countryRngNm).Address.Substring(1, 2) & (wks.Range(countryRngNm).Row + 1).ToString, wks.Range(countryRngNm).Address.Substring(1, 2) & rngEnd.ToString)
             chrtRngYColname = pvUtilities.GetExcelColumnName(wks.Range(countryRngNm).Column + 1)
-            chrtRngY = wks.Range(chrtRngYColname & (wks.Range(countryRngNm).Row + 1).ToString, chrtRngYColname & (wks.Range(countryRngNm).Row + rngEnd).ToString)
+            chrtRngY = wks.Range(chrtRngYColname & (wks.Range(countryRngNm).Row + 1).ToString, chrtRngYColname & rngEnd.ToString)
             chartGenerator(wks, chrtRngX, chrtRngY, chrtNm, chrtLeft, chrtTop, chrtWidth)
 
         Catch ex As Exception
@@ -122,7 +122,7 @@ Partial Public Class ChartReportGenerator
         Try
             chrtRngX = wks.Range(wks.Range(IndustryRngNm).Address.Substring(1, 2) & (wks.Range(IndustryRngNm).Row + 1).ToString, wks.Range(IndustryRngNm).Address.Substring(1, 2) & rngEnd.ToString)
             chrtRngYColname = pvUtilities.GetExcelColumnName(wks.Range(IndustryRngNm).Column + 1)
-            chrtRngY = wks.Range(chrtRngYColname & (wks.Range(IndustryRngNm).Row + 1).ToString, chrtRngYColname & (wks.Range(IndustryRngNm).Row + rngEnd).ToString)
+            chrtRngY = wks.Range(chrtRngYColname & (wks.Range(IndustryRngNm).Row + 1).ToString, chrtRngYColname & rngEnd.ToString)
             chartGenerator(wks, chrtRngX, chrtRngY, chrtNm, chrtLeft, chrtTop, chrtWidth)
 
         Catch ex As Exception
@@ -141,7 +141,7 @@ Partial Public Class ChartReportGenerator
         Try
             chrtRngX = wks.Range(wks.Range(PDRngNm).Address.Substring(1, 2) & (wks.Range(PDRngNm).Row + 1).ToString, wks.Range(PDRngNm).Address.Substring(1, 2) & rngEnd.ToString)
             chrtRngYColname = pvUtilities.GetExcelColumnName(wks.Range(PDRngNm).Column + 1)
-            chrtRngY = wks.Range(chrtRngYColname & (wks.Range(PDRngNm).Row + 1).ToString, chrtRngYColname & (wks.Range(PDRngNm).Row + rngEnd).ToString)
+            chrtRngY = wks.Range(chrtRngYColname & (wks.Range(PDRngNm).Row + 1).ToString, chrtRngYColname & rngEnd.ToString)
             chartGenerator(wks, chrtRngX, chrtRngY, chrtNm, chrtLeft, chrtTop, chrtWidth)
 
         Catch ex As Exception
@@ -160,7 +160,7 @@ Partial Public Class ChartReportGenerator
         Try
             chrtRngX = wks.Range(wks.Range(RatingsRngNm).Address.Substring(1, 2) & (wks.Range(RatingsRngNm).Row + 1).ToString, wks.Range(RatingsRngNm).Address.Substring(1, 2) & rngEnd.ToString)
             chrtRngYColname = pvUtilities.GetExcelColumnName(wks.Range(RatingsRngNm).Column + 1)
-            chrtRngY = wks.Range(chrtRngYColname & (wks.Range(RatingsRngNm).Row + 1).ToString, chrtRngYColname & (wks.Range(RatingsRngNm).Row + rngEnd).ToString)
+            chrtRngY = wks.Range(chrtRngYColname & (wks.Range(RatingsRngNm).Row + 1).ToString, chrtRngYColname & rngEnd.ToString)
             chartGenerator(wks, chrtRngX, chrtRngY, chrtNm, chrtLeft, chrtTop, chrtWidth)
 
         Catch ex As Exception
@@ -179,7 +179,7 @@ Partial Public Class ChartReportGenerator
         Try
             chrtRngX = wks.Range(wks.Range(AmoRngNm).Address.Substring(1, 2) & (wks.Range(AmoRngNm).Row + 1).ToString, wks.Range(AmoRngNm).Address.Substring(1, 2) & rngEnd.ToString)
             chrtRngYColname = pvUtilities.GetExcelColumnName(wks.Range(AmoRngNm).Column + 1)
-            chrtRngY = wks.Range(chrtRngYColname & (wks.Range(AmoRngNm).Row + 1).ToString, chrtRngYColname & (wks.Range(AmoRngNm).Row + rngEnd).ToString)
+            chrtRngY = wks.Range(chrtRngYColname & (wks.Range(AmoRngNm).Row + 1).ToString, chrtRngYColname & rngEnd.ToString)
             chartGenerator(wks, chrtRngX, chrtRngY, chrtNm, chrtLeft, chrtTop, 650)
 
         Catch ex As Exception
@@ -379,7 +379,7 @@ Partial Public Class ChartReportGenerator
                 range.Text = "PF Correlation Tables"
                 range = doc.Sections(secNo).Range()
                 range.Select()
-                copyLongCorrelationTables(SimParamSheet.Application, wrd, pfPsht, "CountryPFStart", "EmergingMarketBasePFEnd", globalData.ValidationData.Instance().GetPfParameterBadCoords())
+                copyLongCorrelationTables(SimParamSheet.Application, wrd, pfPsht, "GlobalBasePFStart", "EmergingMarketBasePFEnd", globalData.ValidationData.Instance().GetPfParameterBadCoords())
                 copyLongCorrelationTables(SimParamSheet.Application, wrd, pfPsht, "RegionPFStart", "RegionPFEnd", globalData.ValidationData.Instance().GetPfParameterBadCoords())
                 copyLongCorrelationTables(SimParamSheet.Application, wrd, pfPsht, "CountryPFStart", "CountryPFEnd", globalData.ValidationData.Instance().GetPfParameterBadCoords())
                 copyLongCorrelationTables(SimParamSheet.Application, wrd, pfPsht, "PFCorrelationREgionLocalStart", "PFCorrelationREgionLocalEnd", globalData.ValidationData.Instance().GetPfParameterBadCoords())
