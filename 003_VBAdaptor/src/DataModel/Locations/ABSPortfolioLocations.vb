@@ -146,8 +146,8 @@ Public Class ABSPortfolioLocations
                 With isLoc.Range
                     ' Offset is relative to ABSFirstCell. For example, with ABSFirstCell at row 5,
                     ' column 2, ABSAssetName at row 8 and ABSLastColumn at column 30, this is
-                    ' Offset(10008, 30), which gives row 10013, column 32.
-                    retVal = New PcmTypes.XlCoordinate(pvUtilities.RangeToCoord(.Offset(lastRow, lastColLoc.Range.Column)), Me.RelativeTo)
+                    ' Offset(10003, 28), which gives row 10008, column 30.
+                    retVal = New PcmTypes.XlCoordinate(pvUtilities.RangeToCoord(.Offset(lastRow - .Row, lastColLoc.Range.Column - .Column)), Me.RelativeTo)
                 End With
             Catch ex As COMException
                 'An exception occurred, this probably means that the dynamic worksheet is no longer valid (user deleted a row or something).

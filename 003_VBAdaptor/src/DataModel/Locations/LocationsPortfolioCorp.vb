@@ -143,13 +143,12 @@ Namespace DataModel.Locations
                     Dim assetNameLocation As ExcelLocation = New ExcelLocation(InitialisedLocation.Workbook, "CorpAssetName")
                     Dim lastColumnLocation As ExcelLocation = New ExcelLocation(InitialisedLocation.Workbook, "CorpLastColumn")
                     With firstCellLocation.Range
-                        ' Excel's Range.Offset adds to the first cell's own row and column, so the
-                        ' result lies beyond CorpFirstCell by 10000 plus the CorpAssetName row,
-                        ' and by the CorpLastColumn column number. For example, with CorpFirstCell
+                        ' Excel's Range.Offset adds to the first cell's own row and column, so
+                        ' CorpFirstCell's position is subtracted. For example, with CorpFirstCell
                         ' at A1, CorpAssetName on row 5 and CorpLastColumn in column 20,
-                        ' Offset(10005, 20) gives row 10006, column 21 (U). The 10000 is the same
+                        ' Offset(10004, 19) gives row 10005, column 20 (T). The 10000 is the same
                         ' shift the constructor uses for the end of each per-asset column.
-                        result = New XlCoordinate(pvUtilities.RangeToCoord(.Offset(10000 + assetNameLocation.Range.Row, lastColumnLocation.Range.Column)), RelativeTo)
+                        result = New XlCoordinate(pvUtilities.RangeToCoord(.Offset(10000 + assetNameLocation.Range.Row - .Row, lastColumnLocation.Range.Column - .Column)), RelativeTo)
                     End With
                 Catch ex As COMException
                     ' Any COMException is caught. Only one raised from get_Range is reported, and

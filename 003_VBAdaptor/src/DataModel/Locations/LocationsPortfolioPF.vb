@@ -115,11 +115,10 @@ Public Class LocationsPortfolioPF
                 Dim lastColumn As New ExcelLocation(InitialisedLocation.Workbook, "PFLastColumn")
 
                 With firstCellLocation
-                    ' Offset adds the asset-name row number and the last-column number to
-                    ' PFFirstCell's own position. For example, PFFirstCell at A1, PFAssetName on
-                    ' row 5 and PFLastColumn in column 40 give Offset(20005, 40), which is row
-                    ' 20006, column 41.
-                    Dim temp As Excel.Range = .Range.Offset(20000 + assetNameLocation.Range.Row, lastColumn.Range.Column)
+                    ' Offset is relative to PFFirstCell, so its own position is subtracted. For
+                    ' example, PFFirstCell at A1, PFAssetName on row 5 and PFLastColumn in column
+                    ' 40 give Offset(20004, 39), which is row 20005, column 40.
+                    Dim temp As Excel.Range = .Range.Offset(20000 + assetNameLocation.Range.Row - .Range.Row, lastColumn.Range.Column - .Range.Column)
                     result = New XlCoordinate(pvUtilities.RangeToCoord(temp), RelativeTo)
                 End With
             Catch ex As COMException

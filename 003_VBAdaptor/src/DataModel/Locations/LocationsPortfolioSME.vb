@@ -158,10 +158,9 @@ Public Class LocationsPortfolioSME
         Dim ssc As New ExcelLocation(InitialisedLocation.Workbook, "SMEAssetName")
         Dim col As New ExcelLocation(InitialisedLocation.Workbook, "SMELastColumn")
 
-        ' Excel's Offset is relative to SMEFirstCell. With SMEFirstCell at row 1, column 1,
-        ' SMEAssetName on row 5 and SMELastColumn in column 40, the result is row 1 + 50000 + 5 =
-        ' 50006, column 1 + 40 = 41.
-        lc = New XlCoordinate(RangeToCoord(sfc.Range.Offset(50000 + ssc.Range.Row, col.Range.Column)), RelativeTo)
+        ' Excel's Offset is relative to SMEFirstCell, so its position is subtracted. With
+        ' SMEAssetName on row 5 and SMELastColumn in column 40, the result is row 50005, column 40.
+        lc = New XlCoordinate(RangeToCoord(sfc.Range.Offset(50000 + ssc.Range.Row - sfc.Range.Row, col.Range.Column - sfc.Range.Column)), RelativeTo)
       Catch e As COMException
         ' Only failures raised from get_Range are reported. Other COM failures are swallowed
         ' silently.
