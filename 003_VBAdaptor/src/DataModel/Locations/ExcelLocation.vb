@@ -83,7 +83,7 @@ Public Class ExcelLocation
         Dim targetRange As Microsoft.Office.Interop.Excel.Range = Nothing
         Dim targetSheet As Microsoft.Office.Interop.Excel.Worksheet = Nothing
 
-        Dim [protected] As Boolean = True
+        Dim [protected] As Boolean = False
 
         ' For a zero-based 3 x 4 array these are 2 and 3, so the target spans 3 rows by 4 columns
         ' from the named cell.
