@@ -6,6 +6,8 @@ Namespace DataModel.Locations
 Public Class ExcelLocationCellRef
     Inherits ExcelLocation
 
+    Private cellRefWorksheet_ As Microsoft.Office.Interop.Excel.Worksheet
+
     'Public constructor that takes worksheet and cellName as argument
     Public Sub New(ByVal targetWorksheet As Microsoft.Office.Interop.Excel.Worksheet, ByVal cellName As String)
 
@@ -22,6 +24,7 @@ Public Class ExcelLocationCellRef
         ' A worksheet's Parent is its workbook.
         Me.workbook_ = targetWorksheet.Parent
         Me.rangeName_ = cellName
+        Me.cellRefWorksheet_ = targetWorksheet
 
     End Sub
 
@@ -29,7 +32,7 @@ Public Class ExcelLocationCellRef
     Public Overrides ReadOnly Property Range() As Microsoft.Office.Interop.Excel.Range
         Get
             Try
-                Return Me.Worksheet.Range(rangeName_)
+                Return Me.cellRefWorksheet_.Range(rangeName_)
             Catch ex As Exception
                 pvUtilities.ReportException(ex)
                 Throw ex
@@ -39,7 +42,7 @@ Public Class ExcelLocationCellRef
 
     Public Overrides ReadOnly Property FullName() As String
         Get
-            Return "[" & Me.Worksheet.Name & "]![" & Me.rangeName_ & "]"
+            Return "[" & Me.cellRefWorksheet_.Name & "]![" & Me.rangeName_ & "]"
         End Get
     End Property
 
