@@ -43,11 +43,11 @@ Namespace DataModel.Locations
                     Dim lastColumn As New ExcelLocation(InitialisedLocation.Workbook, "MapLastColumn")
 
                     With el.Range
-                        ' Range.Row and Range.Column are absolute 1-based sheet positions, used
-                        ' here as offsets from MapFirstCell. For example, MapFirstCell at B3 and
-                        ' MapLastColumn at M1 give Offset(50001, 13), which is row 50004, column
-                        ' O. An offset past the sheet edge raises a COM error.
-                        cp = New XlCoordinate(pvUtilities.RangeToCoord(.Offset(50000 + lastColumn.Range.Row, lastColumn.Range.Column)), RelativeTo)
+                        ' Range.Row and Range.Column are absolute 1-based sheet positions, so the
+                        ' position of MapFirstCell is subtracted to get offsets from it. For example,
+                        ' MapFirstCell at B3 and MapLastColumn at M1 give Offset(49998, 11), which
+                        ' is row 50001, column M. An offset past the sheet edge raises a COM error.
+                        cp = New XlCoordinate(pvUtilities.RangeToCoord(.Offset(50000 + lastColumn.Range.Row - .Row, lastColumn.Range.Column - .Column)), RelativeTo)
                     End With
                 Catch e As COMException
                     ' On a COM failure the property returns Nothing. Only errors from get_Range
