@@ -34,10 +34,10 @@ Public Class pvLocationsOutputPtflCorporateStats
         shiftedLocs_.Add("OutStatCorpOCU", New PcmTypes.CoordinatePair(OutStatCorpOCU, OutStatCorpListEnd))
 
         shiftedLocs_.Add("OutStatCorpCountryDistStart", New PcmTypes.CoordinatePair(OutStatCorpCountryDistStart, OutStatCorpCountryDistEnd))
-        shiftedLocs_.Add("OutStatCorpSectorDistStart", New PcmTypes.CoordinatePair(OutStatCorpSectorDistStart, OutStatCorpCountryDistEnd))
+        shiftedLocs_.Add("OutStatCorpSectorDistStart", New PcmTypes.CoordinatePair(OutStatCorpSectorDistStart, OutStatCorpSectorDistEnd))
         shiftedLocs_.Add("OutStatCorpWALDistStart", New PcmTypes.CoordinatePair(OutStatCorpWALDistStart, OutStatCorpWALDistEnd))
         shiftedLocs_.Add("OutStatCorpRRDistStart", New PcmTypes.CoordinatePair(OutStatCorpRRDistStart, OutStatCorpRRDistEnd))
-        shiftedLocs_.Add("OutStatCorpRatingDistStart", New PcmTypes.CoordinatePair(OutStatCorpRatingDistStart, OutStatCorpCountryDistEnd))
+        shiftedLocs_.Add("OutStatCorpRatingDistStart", New PcmTypes.CoordinatePair(OutStatCorpRatingDistStart, OutStatCorpRatingDistEnd))
         ' This table has no end name and ends at OutStatCorpListEnd, like the list columns.
         shiftedLocs_.Add("OutStatCorpSectorCountryRatingDistStart", New PcmTypes.CoordinatePair(OutStatCorpSectorCountryRatingDistStart, OutStatCorpListEnd))
         shiftedLocs_.Add("OutStatCorpAmoDistStart", New PcmTypes.CoordinatePair(OutStatCorpAmoDistStart, OutStatCorpAmoDistEnd))
