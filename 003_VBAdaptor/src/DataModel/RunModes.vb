@@ -88,6 +88,7 @@ Public Class Lookup(Of V)
   End Sub  ' new
 
   Sub New(ByVal value As SortedDictionary(Of String, V))
+    cmp_ = New LowerCaseComparer()
     ' Entries are copied into a new dictionary, so later changes to value do not reach this
     ' Lookup.
     mapping_ = New SortedDictionary(Of String, V)(value, cmp_)
