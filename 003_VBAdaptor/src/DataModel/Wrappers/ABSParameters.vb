@@ -613,6 +613,8 @@ Namespace DataModel.Wrappers
                             Dim fcAsXlCoord As XlCoordinate
 
                             fcAsXlCoord = .Item("OCUCorrelStressABS").BottomRight
+                            xlRng1 = topLeft_.Workbook.Application.Union(xlRng1, topLeft_.Range.Offset(fcAsXlCoord.Row, fcAsXlCoord.Col))
+
                             fcAsXlCoord = .Item("OCURatingStressABS").BottomRight
                             ' Single-cell coordinates are offsets from topLeft_, so each cell is
                             ' reached with Range.Offset rather than by absolute address.
