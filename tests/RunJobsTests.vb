@@ -292,10 +292,14 @@ Public Class RunJobsTests
     End Function
 
     ' Save portfolio writes the inputs and results; Load portfolio of that file fills the cleared
-    ' sheets again, and they save to the same file. Save PCM file validates and writes.
+    ' sheets again, an ABS amortisation year left blank included, and they save to the same file.
+    ' Save PCM file validates and writes.
     <Fact>
     Public Sub SaveAndLoadRoundTrip()
         m.Click("Run", "Run simulation", True)
+        Dim amortisation As Excel.Range = m.Sheet("ABS Portfolio").Range("ABSAmortisationStart").Offset(1, 1)
+        amortisation.Value = Nothing
+        amortisation.Offset(0, 1).Value = 0.5
         Dim saved As String = Save("Save portfolio", "SaveAs .xml", "example.xml")
         Dim text As String = File.ReadAllText(saved)
         Assert.Contains("<OutRiskMeasures>", text)
@@ -308,6 +312,7 @@ Public Class RunJobsTests
         m.Click("Portfolio", "Load portfolio")
         NoMessages()
         Assert.NotNull(Cell("Corporate Portfolio", "CorpAssetId", 1))
+        Assert.Equal({Nothing, 0.5}, {amortisation.Value, amortisation.Offset(0, 1).Value})
         Assert.Equal(mean, RiskMeasure(17))
         Assert.True(CDbl(Cell("Corp Stats", "OutStatCorpPtflPropsStart", 0, 1)) > 0)
         ' The same but for the case of the n/a placeholders and an empty attribute left out.

@@ -94,10 +94,10 @@ Namespace DataModel.Wrappers
                                 If (_a.AType Is Nothing) = False Then
                                     If LTrim(LCase(_a.AType.v)) = "structured finance" Then
                                         If (_a.AID Is Nothing) = False Then
-                                            ' Dictionary.Add throws if two structured-finance
-                                            ' Asset entries share an id, and CLng throws if an id
-                                            ' is not numeric. Either case aborts the whole read.
-                                            _added.Add(CLng(_a.AID.v), _count)
+                                            ' Only numeric ids are recorded, and a repeated id
+                                            ' keeps the latest count; neither case stops the read.
+                                            Dim _id As Long
+                                            If Long.TryParse(CStr(_a.AID.v), _id) Then _added(_id) = _count
                                             Dim _assTmp As New pvXML.IODataPtflAsst
                                             _assTmp.Ain = ConvertAssetToAin(_a)
                                             lsassts.Add(_assTmp)
@@ -308,16 +308,15 @@ Namespace DataModel.Wrappers
                                         If Not .AoSch Is Nothing Then
                                             'copy out the annual amortisation schedule
                                             Dim _ind As Long = 0
-                                            ' The index stored in each schedule pair is not read
-                                            ' here. Values are placed by position, and Nothing
-                                            ' entries are skipped without advancing the column.
-                                            ' For example, entries [Nothing, x] put x in the first
-                                            ' schedule column.
+                                            ' Values are placed by the month index stored in each
+                                            ' schedule pair, matching WriteToXML: 12 goes to the
+                                            ' first schedule column, 36 to the third. Nothing
+                                            ' entries are skipped.
                                             For Each _am In .AoSch
                                                 If Not _am Is Nothing Then
                                                     _cp = coords_.Item("ABSAmortisationStart")
+                                                    _ind = _am.i \ 12 - 1
                                                     _data(_cp.TopLeft.Row + _asstCount, _cp.TopLeft.Col + _ind) = _am.v
-                                                    _ind += 1
                                                 End If
                                             Next
 
@@ -831,7 +830,7 @@ Namespace DataModel.Wrappers
                     Return _ret
                 End If
 
-                Return MyBase.Validate
+                Return MyBase.ValidateOutput
             End Function
 
             ''' <summary>
@@ -875,7 +874,7 @@ Namespace DataModel.Wrappers
                             _rg = topLeft_.Range.Offset(_tl2.Row, _tl2.Col)
                             ' Height and width are measured from the asset-name column's top-left
                             ' to the layout's last cell.
-                            _rg = _rg.Resize(coords_.LastCell.Row - _tl2.Row, coords_.LastCell.Col - _tl2.Col)
+                            _rg = _rg.Resize(coords_.LastCell.Row - _tl2.Row + 1, coords_.LastCell.Col - _tl2.Col + 1)
                         End If
 
 
