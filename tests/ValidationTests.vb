@@ -87,8 +87,9 @@ Public Class ValidationTests
         Return w
     End Function
 
-    ' The Validate job: the example portfolio reports nothing; a bad rating, a negative notional and
-    ' an empty maturity are reported by their coordinates, coloured, and their sheet is named.
+    ' The Validate job: the example portfolio reports nothing; a bad rating, a negative notional, an
+    ' empty maturity and an empty issuer ID are reported by their coordinates, coloured, and their
+    ' sheet is named.
     <Fact>
     Public Sub ValidateJobReportsBadCorporateCells()
         Dim wb As Microsoft.Office.Interop.Excel.Workbook = Nothing
@@ -98,10 +99,11 @@ Public Class ValidationTests
 
         Dim ws As Microsoft.Office.Interop.Excel.Worksheet = CType(wb.Worksheets("Corporate Portfolio"), Microsoft.Office.Interop.Excel.Worksheet)
         Dim first As Microsoft.Office.Interop.Excel.Range = ws.Range("CorpFirstCell")
-        Dim bad() As Microsoft.Office.Interop.Excel.Range = {ws.Range("CorpFitchRating").Offset(1, 0), ws.Range("CorpMasterNotional").Offset(2, 0), ws.Range("CorpMaturity").Offset(1, 0)}
+        Dim bad() As Microsoft.Office.Interop.Excel.Range = {ws.Range("CorpFitchRating").Offset(1, 0), ws.Range("CorpMasterNotional").Offset(2, 0), ws.Range("CorpMaturity").Offset(1, 0), ws.Range("CorpIssuerId").Offset(1, 0)}
         bad(0).Value = "ZZ"
         bad(1).Value = -5
         bad(2).Value = Nothing
+        bad(3).Value = Nothing
         w.Refresh()
         VBAdaptor.globalData.ValidationData.Instance.SetAssetIDList(New List(Of String))
         Dim report As VBAdaptor.pvUtilities.ValidationErrorReport = w.Validate()

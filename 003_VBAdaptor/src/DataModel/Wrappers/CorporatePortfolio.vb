@@ -78,10 +78,11 @@ Public Module CorporatePortfolio
                         ' is not treated as corporate and is skipped.
                         If thisOldAsset IsNot Nothing AndAlso thisOldAsset.AType IsNot Nothing AndAlso LTrim(LCase(thisOldAsset.AType.v)) = "corporate" Then
                             If thisOldAsset.AID IsNot Nothing Then
-                                ' Dictionary.Add throws on a repeated asset ID, so two corporate
-                                ' assets with the same ID stop the load. The counter advances for
-                                ' every corporate asset, including those without an ID.
-                                assetIdToIndex.Add(thisOldAsset.AID.v, counter)
+                                ' Only numeric IDs are recorded, and a repeated ID keeps the index of
+                                ' its last occurrence. The counter advances for every corporate
+                                ' asset, including those without an ID.
+                                Dim assetId As Long
+                                If Long.TryParse(thisOldAsset.AID.v, assetId) Then assetIdToIndex(assetId) = counter
                                 Dim thisAsst As New pvXML.IODataPtflAsst
                                 thisAsst.Ain = ConvertAssetToAin(thisOldAsset)
                                 localListOfAsst.Add(thisAsst)
@@ -860,7 +861,7 @@ Public Module CorporatePortfolio
                     If thisCoord IsNot Nothing Then
                         Dim fullEntryAreaUpperLeft As VBAdaptor.PcmTypes.XlCoordinate = thisCoord.TopLeft
                         fullEntryArea = topLeft_.Range.Offset(fullEntryAreaUpperLeft.Row, fullEntryAreaUpperLeft.Col)
-                        fullEntryArea = fullEntryArea.Resize(coords_.LastCell.Row - fullEntryAreaUpperLeft.Row, coords_.LastCell.Col - fullEntryAreaUpperLeft.Col)
+                        fullEntryArea = fullEntryArea.Resize(coords_.LastCell.Row - fullEntryAreaUpperLeft.Row + 1, coords_.LastCell.Col - fullEntryAreaUpperLeft.Col + 1)
                     End If
                     Dim thisCoord2 As VBAdaptor.PcmTypes.CoordinatePair = coords_.Item("CorpInnerProperties")
                     If thisCoord2 IsNot Nothing Then
@@ -1191,7 +1192,9 @@ Public Module CorporatePortfolio
                 End If
 
                 'Check whether the Key (here ID) is in the Dictionary Or not.
-                If issuerDict.TryGetValue(issuer_IDNumber, issuerDictTuple) Then
+                If issuer_IDNumber Is Nothing Then
+                    'Rows without an issuer ID carry no issuer, so there is nothing to compare
+                ElseIf issuerDict.TryGetValue(issuer_IDNumber, issuerDictTuple) Then
                     'Item already exist in the dictionary
                     'Hence, we need to check whether the industry & country have the same values as previously
                     If pvUtilities.BadPortfolioStringValueInput(issuer_Industry, coordIndustry, issuerDictTuple.Item1, False, _badCoords, "") Or pvUtilities.BadPortfolioStringValueInput(issuer_Country, coordCountry, issuerDictTuple.Item2, False, _badCoords, "") Then
