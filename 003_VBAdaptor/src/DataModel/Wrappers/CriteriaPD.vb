@@ -101,15 +101,16 @@ Namespace DataModel.Wrappers
 
                 If IO.File.Exists(pathAndFileName) Then
                     ' Read lines 
-                    Dim lines() As String = IO.File.OpenText(pathAndFileName).ReadToEnd.Split(Environment.NewLine)
+                    Dim lines() As String = IO.File.ReadAllText(pathAndFileName).Split(Environment.NewLine)
 
                     Dim cells() As String
                     Dim idx As Integer = 1
-                    For rowIdx As Integer = 0 To Math.Max(UBound(lines) - 1, 0)
+                    For rowIdx As Integer = 0 To UBound(lines)
                         'read to rowIdx
 
                         'split on comma letters
                         cells = lines(rowIdx).Trim.Split(",")
+                        If cells(0).Length = 0 Then Continue For
 
                         ' Check for special characters
                         Select Case cells(0)(0)
