@@ -95,16 +95,17 @@ Namespace DataModel.Wrappers
 
                 If IO.File.Exists(pathAndFileName) Then
                     ' Read lines 
-                    Dim lines() As String = IO.File.OpenText(pathAndFileName).ReadToEnd.Split(Environment.NewLine)
+                    Dim lines() As String = IO.File.ReadAllText(pathAndFileName).Split(Environment.NewLine)
 
                     Dim cells() As String
                     Dim idx As Integer = 1
-                    For rowIdx As Integer = 0 To Math.Max(UBound(lines) - 1, 0)
+                    For rowIdx As Integer = 0 To UBound(lines)
 
                         cells = lines(rowIdx).Trim.Split(",")
+                        Dim lead As String = If(cells(0).Length > 0, cells(0).Substring(0, 1), "")
 
                         ' Check for special characters
-                        Select Case cells(0)(0)
+                        Select Case lead
 
                             Case "/" ' Is a header line
                                 For colIdx As Integer = 0 To UBound(lines(0).Split(","))
@@ -115,7 +116,7 @@ Namespace DataModel.Wrappers
 
 
                         '' Note that these are protective validations to prevent us copying data in the template file that is already populated
-                        If cells(0)(0) <> "@" And cells(0)(0) <> "/" _
+                        If lead <> "@" And lead <> "/" _
                             AndAlso selectIdxList.Contains(rowIdx) Then
 
                             For colIdx As Integer = 0 To UBound(lines(0).Split(","))
