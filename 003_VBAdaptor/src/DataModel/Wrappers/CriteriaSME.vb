@@ -152,19 +152,20 @@ Namespace DataModel.Wrappers
             Public Sub ReadCSV(pathAndFileName As String, ByRef data(,) As Object, coords As VBAdaptor.PcmTypes.CoordinatePair, ByRef selectIdxList As List(Of Integer))
                 If IO.File.Exists(pathAndFileName) Then
                     ' Read lines 
-                    Dim lines() As String = IO.File.OpenText(pathAndFileName).ReadToEnd.Split(Environment.NewLine)
+                    Dim lines() As String = IO.File.ReadAllText(pathAndFileName).TrimEnd.Split(Environment.NewLine)
 
                     Dim cells() As String
                     Dim idx As Integer = 1
-                    For rowIdx As Integer = 0 To Math.Max(UBound(lines) - 1, 0)
+                    For rowIdx As Integer = 0 To Math.Max(UBound(lines), 0)
 
                         cells = lines(rowIdx).Trim.Split(",")
+                        If cells(0).Length = 0 Then Continue For
 
                         ' Check for special characters
                         Select Case cells(0)(0)
 
-                            ' A blank line throws at cells(0)(0) above. Header lines go into the
-                            ' start row itself, so each "/" line overwrites the one before.
+                            ' Header lines go into the start row itself, so each "/" line
+                            ' overwrites the one before.
                             Case "/" ' Is a header line
                                 For colIdx As Integer = 0 To UBound(lines(0).Split(","))
                                     data(coords.TopLeft.Row, coords.TopLeft.Col + colIdx) = cells(colIdx) ' Write the whole thing
