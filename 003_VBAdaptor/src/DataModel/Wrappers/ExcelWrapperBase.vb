@@ -93,12 +93,12 @@ Public Class Block
     End Property
 
     Public Function CheckCoordinate(coord As PcmTypes.XlCoordinate) As Boolean
-        Return coord.Row <= EndPt.Row AndAlso coord.Col <= EndPt.Col
+        Return coord.Row < Size.Row AndAlso coord.Col < Size.Col
     End Function
 
     Public Function CheckSizes(ByVal coords As PcmTypes.CoordinatePair) As Boolean
-        ' The area's bottom-right, measured from StartPt, must fit within Size.
-        Return coords.BottomRight.Row - StartPt.Row <= Size.Row AndAlso coords.BottomRight.Col - StartPt.Col <= Size.Col
+        ' The area's bottom-right, as an index into data_, must fit within Size.
+        Return coords.BottomRight.Row < Size.Row AndAlso coords.BottomRight.Col < Size.Col
     End Function
 
     Public Sub Add(ByVal _coords As PcmTypes.CoordinatePair, ByVal _key As String)
@@ -201,12 +201,14 @@ Partial Public MustInherit Class ExcelWrapperBase
     Public Overrides Sub Publish()
         If IsValidWrapper Then
             ' This stops Excel from showing prompts while protection changes and data is written.
+            Dim alerts As Boolean = topLeft_.Worksheet.Application.DisplayAlerts
             topLeft_.Worksheet.Application.DisplayAlerts = False
             ' The write must stay between unprotecting and reprotecting the sheet, because the
             ' sheet is protected.
             pvUtilities.ProtectSheet(topLeft_.Worksheet, "narses_sheets", False)
             pvUtilities.ArrayToRange(topLeft_.Range, block_.AllData)
             pvUtilities.ProtectSheet(topLeft_.Worksheet, "narses_sheets", True)
+            topLeft_.Worksheet.Application.DisplayAlerts = alerts
         End If
     End Sub
 
@@ -409,7 +411,7 @@ Partial Public MustInherit Class ExcelWrapperBase
     Protected Overridable Function InnerBlocksPresentHelper(ByVal coords_ As DataModel.Locations.LocationsBase, ByVal NumRows As Integer) As Dictionary(Of String, PcmTypes.CoordinatePair)
         Dim _innerCoords As New Dictionary(Of String, PcmTypes.CoordinatePair)
         For Each pair As KeyValuePair(Of String, PcmTypes.CoordinatePair) In coords_.DataEntryAreas
-            If pair.Value.TopLeft IsNot Nothing And pair.Value.BottomRight IsNot Nothing Then
+            If pair.Value IsNot Nothing AndAlso pair.Value.TopLeft IsNot Nothing AndAlso pair.Value.BottomRight IsNot Nothing Then
                 With pair.Value
                     _innerCoords(pair.Key) = New PcmTypes.CoordinatePair(.TopLeft, New PcmTypes.XlCoordinate(.TopLeft.Row + NumRows, .BottomRight.Col))
                 End With
@@ -443,7 +445,7 @@ Partial Public MustInherit Class ExcelWrapperBase
                     ' The height is BottomRight.Row - TopLeft.Row, with a minimum of 1.
                     ' TopLeft.Row 4 and BottomRight.Row 10 cover six rows, starting four below the
                     ' top-left cell.
-                    topLeft_.Range.Offset(.TopLeft.Row, 1).Resize(Math.Max(1, .BottomRight.Row - .TopLeft.Row), 0).Rows.Hidden = _hide
+                    topLeft_.Range.Offset(.TopLeft.Row, 1).Resize(Math.Max(1, .BottomRight.Row - .TopLeft.Row), 1).Rows.Hidden = _hide
                 End If
             End With
             pvUtilities.ProtectSheet(topLeft_.Worksheet, "narses_sheets", True)
