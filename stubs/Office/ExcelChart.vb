@@ -52,7 +52,7 @@ Namespace Microsoft.Office.Interop.Excel
     End Sub
 
     ''' <summary>Takes the chart off its sheet.</summary>
-    Public Sub Cut()
+    Public Sub Delete()
       sheet_.Charts.Remove(Me)
       sheet_.Changed()
     End Sub

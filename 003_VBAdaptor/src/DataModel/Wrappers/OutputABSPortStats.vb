@@ -407,7 +407,7 @@ Namespace DataModel.Wrappers
 
                         For Each chtObj In coords_.InitialisedLocation.Worksheet.ChartObjects
                             If Not chtObj Is Nothing Then
-                                chtObj.Cut()
+                                chtObj.Delete()
                             End If
                         Next
                         coords_.InitialisedLocation.Worksheet.Protect("<sheet-protection-password>")
