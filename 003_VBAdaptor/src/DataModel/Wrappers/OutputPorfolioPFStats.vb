@@ -184,10 +184,9 @@ Public Class pvWrapperOutputPortPFStats
 
         End If
 
-        ' All writing to the sheet happens only inside this block, including the Refresh of the
-        ' grid and the chart redraw. It runs only when at least one top-obligor pair with a name
-        ' was read. With none, the property values put into the grid above stay in the local grid
-        ' only.
+        ' The chart redraw happens only inside this block. It runs only when at least one
+        ' top-obligor pair with a name was read. With none, only the grid is refreshed to the
+        ' sheet.
         If countryDistDict.Count > 0 Then
             AsstList = statGenerator.generateLargeOblgList(xmlInput, countryDistDict)
             If AsstList.Count > 0 Then
@@ -362,16 +361,18 @@ Public Class pvWrapperOutputPortPFStats
 
             End If
 
-            ' The sheet is unprotected so the chart objects can be cut. It is protected again
+            ' The sheet is unprotected so the chart objects can be deleted. It is protected again
             ' before the grid is refreshed.
             Me.coords_.InitialisedLocation.Worksheet.Unprotect("<sheet-password>")
 
             ' deleting the existing charts on this sheet
-            For Each tempChart As Excel.ChartObject In Me.coords_.InitialisedLocation.Worksheet.ChartObjects
+            Dim chartObjs As Excel.ChartObjects = CType(Me.coords_.InitialisedLocation.Worksheet.ChartObjects, Excel.ChartObjects)
+            For idx As Int32 = chartObjs.Count To 1 Step -1
+                Dim tempChart As Excel.ChartObject = CType(chartObjs.Item(idx), Excel.ChartObject)
                 If (Not tempChart Is Nothing) Then
-                    ' Cut takes each chart off the sheet, so every chart below is built from
+                    ' Delete takes each chart off the sheet, so every chart below is built from
                     ' scratch rather than updated.
-                    tempChart.Cut()
+                    tempChart.Delete()
                 End If
             Next
 
@@ -396,6 +397,8 @@ Public Class pvWrapperOutputPortPFStats
             ' This reset has to stay. Without it, the next call would add its count on top of this
             ' one.
             amoRngXCnt = 0
+        Else
+            MyBase.Refresh(grid)
         End If
 
     End Sub
