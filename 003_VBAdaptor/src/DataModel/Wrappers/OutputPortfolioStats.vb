@@ -133,7 +133,7 @@ Public Module OutputPortfolioStats
                 If Not xmlInput.OutPortfolioStats.PtflAll Is Nothing Then
                     If Not xmlInput.OutPortfolioStats.PtflAll.TopOblgList Is Nothing Then
                         For Each val As SISPair In xmlInput.OutPortfolioStats.PtflAll.TopOblgList
-                            If Not val Is Nothing And Not val.s Is Nothing Then
+                            If Not val Is Nothing AndAlso Not val.s Is Nothing Then
                                 ' Dictionary.Add throws ArgumentException on a duplicate key, so
                                 ' two top obligors with the same name stop the fill.
                                 largeOblgList.Add(val.s, val.v)
@@ -225,15 +225,15 @@ Public Module OutputPortfolioStats
                                 ' Entries with a value of zero or below are skipped, so rows are
                                 ' packed with no gaps and countryRngXCnt counts only the rows
                                 ' written. For example, weights 0.4, 0, 0.6 give 2 rows.
-                                If Not val Is Nothing And val.v > 0 Then
+                                If Not val Is Nothing AndAlso val.v > 0 Then
                                     cache(loc.TopLeft.Row + idxLargeOblgList, loc.TopLeft.Col + 0) = val.s
                                     cache(loc.TopLeft.Row + idxLargeOblgList, loc.TopLeft.Col + 1) = val.v
                                     cache(loc.TopLeft.Row + idxLargeOblgList, loc.TopLeft.Col + 2) = val.ss
                                     idxLargeOblgList = idxLargeOblgList + 1
                                 End If
                             Next
-                            countryRngXCnt = idxLargeOblgList
                         End If
+                        countryRngXCnt = idxLargeOblgList
 
                         idxLargeOblgList = 0
                         loc = coords_("OutStatALLWALDistStart")
@@ -259,8 +259,8 @@ Public Module OutputPortfolioStats
                                     idxLargeOblgList = idxLargeOblgList + 1
                                 End If
                             Next
-                            baseRRrngXCnt = idxLargeOblgList
                         End If
+                        baseRRrngXCnt = idxLargeOblgList
 
                         idxLargeOblgList = 0
                         loc = coords_("OutStatALLPDDistStart")
@@ -273,8 +273,8 @@ Public Module OutputPortfolioStats
                                 End If
                             Next
 
-                            PDrngxCnt = idxLargeOblgList
                         End If
+                        PDrngxCnt = idxLargeOblgList
 
                         ' The amortisation distribution is written only when the portfolio has
                         ' assets.
@@ -310,7 +310,7 @@ Public Module OutputPortfolioStats
                         .Unprotect("narses_sheets")
                         For Each chtObj As Excel.ChartObject In .ChartObjects()
                             If Not chtObj Is Nothing Then
-                                chtObj.Cut()
+                                chtObj.Delete()
                             End If
                         Next
                         .Protect("narses_sheets")
