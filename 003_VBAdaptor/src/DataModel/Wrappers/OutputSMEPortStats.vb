@@ -161,7 +161,7 @@ Public Module OutputSMEPortStats
 
                     If xmlInput.OutPortfolioStats.PtflCorpSME.TopOblgList IsNot Nothing Then
                         For Each xmlSIS As pvXML.SISPair In xmlInput.OutPortfolioStats.PtflCorpSME.TopOblgList
-                            If xmlSIS IsNot Nothing And xmlSIS.s IsNot Nothing Then
+                            If xmlSIS IsNot Nothing AndAlso xmlSIS.s IsNot Nothing Then
                                 ' Dictionary.Add throws an ArgumentException when the same name
                                 ' appears twice in TopOblgList.
                                 issuerList.Add(xmlSIS.s, CDbl(xmlSIS.v))
@@ -174,10 +174,9 @@ Public Module OutputSMEPortStats
             End If
             ''Find largest obligor list
             i = 0
-            ' Everything below runs only when at least one top obligor was read. That includes the
-            ' distribution tables, the sheet refresh and the chart redraw. With an empty or
-            ' missing TopOblgList the cached values are never written to the sheet and the charts
-            ' stay as they were.
+            ' Only the obligor rows depend on at least one top obligor being read. The
+            ' distribution tables, the sheet refresh and the chart redraw run whenever portfolio
+            ' stats are present, even with an empty or missing TopOblgList.
             If issuerList.Count > 0 Then
                 objLargeOblgList = statGenerator.generateLargeOblgList(xmlInput, issuerList)
                 If objLargeOblgList.Count > 0 Then
@@ -282,6 +281,7 @@ Public Module OutputSMEPortStats
                     ' WriteToXML uses this count to size the Asset ID array.
                     chrtRepoGenerator.setObligorListCountSME(objLargeOblgList.Count)
                 End If
+            End If
 
                 If xmlInput.OutPortfolioStats IsNot Nothing Then
                     If xmlInput.OutPortfolioStats.PtflCorpSME IsNot Nothing Then
@@ -294,7 +294,7 @@ Public Module OutputSMEPortStats
                                 ' written rows, so the chart spans exactly the rows filled. When
                                 ' the list is missing the field keeps its value from the previous
                                 ' call.
-                                If CntryDist IsNot Nothing And CntryDist.v > 0 Then
+                                If CntryDist IsNot Nothing AndAlso CntryDist.v > 0 Then
                                     rngData(coordLoc.TopLeft.Row + i, coordLoc.TopLeft.Col + 0) = CntryDist.s
                                     rngData(coordLoc.TopLeft.Row + i, coordLoc.TopLeft.Col + 1) = CntryDist.v
                                     rngData(coordLoc.TopLeft.Row + i, coordLoc.TopLeft.Col + 2) = CntryDist.ss
@@ -312,7 +312,7 @@ Public Module OutputSMEPortStats
                             For Each indDist As pvXML.SISPair In xmlInput.OutPortfolioStats.PtflCorpSME.SubSectorDist
                                 ' As for countries, only positive shares are written and
                                 ' industryRngXCnt counts the written rows.
-                                If indDist IsNot Nothing And indDist.v > 0 Then
+                                If indDist IsNot Nothing AndAlso indDist.v > 0 Then
                                     rngData(coordLoc.TopLeft.Row + i, coordLoc.TopLeft.Col + 0) = indDist.s
                                     rngData(coordLoc.TopLeft.Row + i, coordLoc.TopLeft.Col + 1) = indDist.v
                                     rngData(coordLoc.TopLeft.Row + i, coordLoc.TopLeft.Col + 2) = indDist.ss
@@ -419,16 +419,20 @@ Public Module OutputSMEPortStats
                             With xmlInput.OutPortfolioStats.PtflCorpSME
                                 If .WAFixedRateMarginDist IsNot Nothing Then
                                     ' The amount percentage array is indexed up to the margin
-                                    ' array's length, so it must have at least as many entries as
-                                    ' the margin array. An empty margin array gives cnt = -1 and
+                                    ' array's length; missing or empty entries leave their cells
+                                    ' as they are. An empty margin array gives cnt = -1 and
                                     ' writes no rows.
                                     Dim cnt As Integer = .WAFixedRateMarginDist.Length - 1
                                     i = 0
                                     While i <= cnt
 
-                                        rngData(coordLoc.TopLeft.Row + i, coordLoc.TopLeft.Col + 0) = .WAFixedRateMarginDist(i).s
-                                        rngData(coordLoc.TopLeft.Row + i, coordLoc.TopLeft.Col + 3) = .WAFixedRateMarginDist(i).v
-                                        rngData(coordLoc.TopLeft.Row + i, coordLoc.TopLeft.Col + 1) = .WAFixedRateAmntPrctDist(i).v
+                                        If .WAFixedRateMarginDist(i) IsNot Nothing Then
+                                            rngData(coordLoc.TopLeft.Row + i, coordLoc.TopLeft.Col + 0) = .WAFixedRateMarginDist(i).s
+                                            rngData(coordLoc.TopLeft.Row + i, coordLoc.TopLeft.Col + 3) = .WAFixedRateMarginDist(i).v
+                                        End If
+                                        If .WAFixedRateAmntPrctDist IsNot Nothing AndAlso i < .WAFixedRateAmntPrctDist.Length AndAlso .WAFixedRateAmntPrctDist(i) IsNot Nothing Then
+                                            rngData(coordLoc.TopLeft.Row + i, coordLoc.TopLeft.Col + 1) = .WAFixedRateAmntPrctDist(i).v
+                                        End If
                                         i += 1
                                     End While
                                 End If
@@ -437,9 +441,13 @@ Public Module OutputSMEPortStats
 
                                     i = 0
                                     While i <= cnt
-                                        rngData(coordLoc.TopLeft.Row + i, coordLoc.TopLeft.Col + 0) = .WAFloatingRateMarginDist(i).s
-                                        rngData(coordLoc.TopLeft.Row + i, coordLoc.TopLeft.Col + 4) = .WAFloatingRateMarginDist(i).v
-                                        rngData(coordLoc.TopLeft.Row + i, coordLoc.TopLeft.Col + 2) = .WAFloatingRateAmntPrctDist(i).v
+                                        If .WAFloatingRateMarginDist(i) IsNot Nothing Then
+                                            rngData(coordLoc.TopLeft.Row + i, coordLoc.TopLeft.Col + 0) = .WAFloatingRateMarginDist(i).s
+                                            rngData(coordLoc.TopLeft.Row + i, coordLoc.TopLeft.Col + 4) = .WAFloatingRateMarginDist(i).v
+                                        End If
+                                        If .WAFloatingRateAmntPrctDist IsNot Nothing AndAlso i < .WAFloatingRateAmntPrctDist.Length AndAlso .WAFloatingRateAmntPrctDist(i) IsNot Nothing Then
+                                            rngData(coordLoc.TopLeft.Row + i, coordLoc.TopLeft.Col + 2) = .WAFloatingRateAmntPrctDist(i).v
+                                        End If
                                         i += 1
                                     End While
                                 End If
@@ -451,11 +459,11 @@ Public Module OutputSMEPortStats
                     Me.coords_.InitialisedLocation.Worksheet.Unprotect("<sheet-password>")
                     ' Existing charts are removed before the data is written and rebuilt
                     ' afterwards, so each call leaves a single fresh set. The sheet is unprotected
-                    ' for the removal and protected again right after. Cut takes each chart off
-                    ' the sheet and places it on the clipboard.
+                    ' for the removal and protected again right after. Delete removes each chart
+                    ' from the sheet.
                     For Each cht As Excel.ChartObject In coords_.InitialisedLocation.Worksheet.ChartObjects
                         If cht IsNot Nothing Then
-                            cht.Cut()
+                            cht.Delete()
                         End If
                     Next
                     Me.coords_.InitialisedLocation.Worksheet.Protect("<sheet-password>")
@@ -490,7 +498,6 @@ Public Module OutputSMEPortStats
                     ' Reset so the next call counts positive amortisation rows from zero.
                     amoRngXCnt = 0
                 End If
-            End If
         End Sub
 
         ''' <summary>
