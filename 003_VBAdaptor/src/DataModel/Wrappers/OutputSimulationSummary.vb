@@ -317,7 +317,7 @@ Public Module OutputSimulationSummary
 
             j = 0
             cpAux = coords_("CFI_CRTiers")
-            If xmlInput.OutCashflowModel.CFI_CureRateTiering IsNot Nothing Then
+            If xmlInput.OutCashflowModel IsNot Nothing AndAlso xmlInput.OutCashflowModel.CFI_CureRateTiering IsNot Nothing Then
                 If xmlInput.OutCashflowModel.CFI_CureRateTiering.CFI_CRTiers IsNot Nothing Then
                     ' One tier per non-null entry is zeroed, in list order. The values themselves
                     ' are ignored for CLO.
@@ -327,7 +327,7 @@ Public Module OutputSimulationSummary
                         j += 1
                     Next
                 End If
-            ElseIf xmlInput.OutCashflowModel.CFIn_CureRateTiering IsNot Nothing Then
+            ElseIf xmlInput.OutCashflowModel IsNot Nothing AndAlso xmlInput.OutCashflowModel.CFIn_CureRateTiering IsNot Nothing Then
                 With xmlInput.OutCashflowModel.CFIn_CureRateTiering
 
                     k = 0
