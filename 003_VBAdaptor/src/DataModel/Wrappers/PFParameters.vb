@@ -246,7 +246,7 @@ Namespace DataModel.Wrappers
                     For Each a As pvXML.CEL In xmlInput.Correl.CTblRegion
                         ' Names in the incoming table must be unique and not Nothing, or
                         ' Dictionary.Add throws before any row is written.
-                        oDict.Add(a.s, a)
+                        If a IsNot Nothing Then oDict.Add(a.s, a)
                     Next
                 End If
 
