@@ -157,7 +157,7 @@ Public Class DataTests
     End Sub
 
     ' Clear portfolios empties the portfolio sheets; Example portfolios fills each with the static
-    ' example's assets of its type.
+    ' example's assets of its type, and the PF issuers' local regions give the sovereign rows.
     <Fact>
     Public Sub ExamplePortfoliosFillEachPortfolioSheet()
         opened.Click("Clear portfolios")
@@ -165,6 +165,7 @@ Public Class DataTests
         opened.Click("Example portfolios")
         Dim types = opened.StaticData.Ptfl.Asst.Select(Function(a) a.Ain.AType.v).ToList
         Assert.Equal({"corporate", "structured finance", "pf", "corpsme"}.Select(Function(t) types.Where(Function(x) x = t).Count()), opened.Assets())
+        Assert.NotNull(opened.Cell("PF Portfolio", "PFSovName", 1, 0).Value)
     End Sub
 
     ' A correlation on the Corporate and on the ABS Parameters sheet, and the number of simulations.

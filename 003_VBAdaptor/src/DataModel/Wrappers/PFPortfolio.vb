@@ -349,9 +349,9 @@ Namespace DataModel.Wrappers
                 Dim issuerCount As Integer = 0
                 For Each singleIssuer As System.Collections.Generic.KeyValuePair(Of String, VBAdaptor.pvXML.Issuer) In allIssuers
                     Dim strCountry As String = ""
-                    ' A sovereign row is written only when the key is found in the local-region
-                    ' map. issuerCount moves on only then, so sovereign rows stay contiguous.
-                    If localRegionToCountry.TryGetValue(LCase$(LTrim(singleIssuer.Key)), strCountry) Then ' check the country rule countries map used by pf.
+                    ' A sovereign row is written only when the issuer's local region is found in the
+                    ' local-region map. issuerCount moves on only then, so sovereign rows stay contiguous.
+                    If localRegionToCountry.TryGetValue(LCase$(LTrim(singleIssuer.Value.PFLocR.v)), strCountry) Then ' check the country rule countries map used by pf.
                         coordPair = coords_("PFSovName")
                         data(coordPair.TopLeft.Row + issuerCount, coordPair.TopLeft.Col) = strCountry
                         Dim issuerDef As VBAdaptor.pvXML.Issuer = CType(singleIssuer.Value, VBAdaptor.pvXML.Issuer)
@@ -910,7 +910,7 @@ Namespace DataModel.Wrappers
                         ' The region starts at the PFAssetName row and runs towards the block's
                         ' last cell.
                         cellToClear = Me.topLeft_.Range.Offset(xlCoord.Row, 0)
-                        cellToClear = cellToClear.Resize(Me.coords_.LastCell.Row - xlCoord.Row, Me.coords_.LastCell.Col - Me.coords_.FirstCell.Col)
+                        cellToClear = cellToClear.Resize(Me.coords_.LastCell.Row - xlCoord.Row, Me.coords_.LastCell.Col - Me.coords_.FirstCell.Col + 1)
 
                     End If
 
