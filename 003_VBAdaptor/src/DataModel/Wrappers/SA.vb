@@ -94,6 +94,7 @@ Namespace DataModel.Wrappers
 					pvUtilities.ProtectSheet(topLeft_.Worksheet, "<sheet-password>", False)
 					Dim cell As Microsoft.Office.Interop.Excel.Range = Nothing
 					Dim area As Microsoft.Office.Interop.Excel.Range = Nothing
+					Dim prior As Microsoft.Office.Interop.Excel.Range = Nothing
 					Try
 
 						Dim cp As CoordinatePair
@@ -112,7 +113,9 @@ Namespace DataModel.Wrappers
 							' Offsets are relative to the block's top-left cell. The size is
 							' inclusive: rows 3 to 12 give 10 rows.
 							area = topLeft_.Range.Offset(topLeftXL.Row, topLeftXL.Col)
+							prior = area
 							area = area.Resize(bottomRightXL.Row - topLeftXL.Row + 1, bottomRightXL.Col - topLeftXL.Col + 1)
+							pvUtilities.ReleaseAnyComObject(prior)
 						End If
 						cp = coords_("SA_Notes_RatingStart")
 						If (Not cp Is Nothing) Then
@@ -120,27 +123,39 @@ Namespace DataModel.Wrappers
 							' Here DistanceX is used as the row span and DistanceY as the column
 							' span. Rows are added to the union one at a time.
 							For ry = 0 To cp.DistanceX
+								pvUtilities.ReleaseAnyComObject(cell)
 								cell = topLeft_.Range.Offset(cp.TopLeft.Row + ry, cp.TopLeft.Col).Resize(1, cp.DistanceY + 1)
+								prior = area
 								area = topLeft_.Workbook.Application.Union(area, cell)
+								pvUtilities.ReleaseAnyComObject(prior)
 							Next
 						End If
 						cp = coords_("SA_NotesStructureStart")
 						If (Not cp Is Nothing) Then
 							For ry = 0 To cp.DistanceX
+								pvUtilities.ReleaseAnyComObject(cell)
 								cell = topLeft_.Range.Offset(cp.TopLeft.Row + ry, cp.TopLeft.Col).Resize(1, cp.DistanceY + 1)
+								prior = area
 								area = topLeft_.Workbook.Application.Union(area, cell)
+								pvUtilities.ReleaseAnyComObject(prior)
 							Next
 						End If
 						cp = coords_("SA_Total_Balance")
 						If (Not cp Is Nothing) Then
+							pvUtilities.ReleaseAnyComObject(cell)
 							cell = topLeft_.Range.Offset(cp.TopLeft.Row, cp.TopLeft.Col).Resize(1, cp.DistanceY + 1)
+							prior = area
 							area = topLeft_.Workbook.Application.Union(area, cell)
+							pvUtilities.ReleaseAnyComObject(prior)
 						End If
 						cp = coords_("SA_AssumptionsStart")
 						If Not cp Is Nothing Then
 							For ry = 0 To cp.DistanceX
+								pvUtilities.ReleaseAnyComObject(cell)
 								cell = topLeft_.Range.Offset(cp.TopLeft.Row + ry, cp.TopLeft.Col).Resize(1, cp.DistanceY + 1)
+								prior = area
 								area = topLeft_.Workbook.Application.Union(area, cell)
+								pvUtilities.ReleaseAnyComObject(prior)
 							Next
 						End If
 
@@ -324,7 +339,7 @@ Namespace DataModel.Wrappers
 							' filled.
 							For i As Integer = 0 To .TSAR.Length - 1
 								For j As Integer = 0 To .TSAR(i).Length - 1
-									objects(cp.TopLeft.Row + i, cp.TopLeft.Col + j) = .TSAR(i)(j).v
+									If .TSAR(i)(j) IsNot Nothing Then objects(cp.TopLeft.Row + i, cp.TopLeft.Col + j) = .TSAR(i)(j).v
 								Next j
 							Next i
 						End With
@@ -336,7 +351,7 @@ Namespace DataModel.Wrappers
 					If Not xmlInput.StructuralAnalysis.PerformingBalance Is Nothing Then
 						With xmlInput.StructuralAnalysis
 							For y As Integer = 0 To .PerformingBalance.Length - 1
-								objects(cp.TopLeft.Row + y, cp.TopLeft.Col) = .PerformingBalance(y).v
+								If .PerformingBalance(y) IsNot Nothing Then objects(cp.TopLeft.Row + y, cp.TopLeft.Col) = .PerformingBalance(y).v
 							Next y
 						End With
 					End If
@@ -347,7 +362,7 @@ Namespace DataModel.Wrappers
 						With xmlInput.StructuralAnalysis
 							For i As Integer = 0 To .CDRRSDD.Length - 1
 								For j As Integer = 0 To .CDRRSDD(i).Length - 1
-									objects(cp.TopLeft.Row + i, cp.TopLeft.Col + j) = .CDRRSDD(i)(j).v
+									If .CDRRSDD(i)(j) IsNot Nothing Then objects(cp.TopLeft.Row + i, cp.TopLeft.Col + j) = .CDRRSDD(i)(j).v
 								Next j
 							Next i
 						End With
@@ -358,7 +373,7 @@ Namespace DataModel.Wrappers
 					If Not xmlInput.StructuralAnalysis.Recoveries Is Nothing Then
 						With xmlInput.StructuralAnalysis
 							For row1 As Integer = 0 To .Recoveries.Length - 1
-								objects(cp.TopLeft.Row + row1, cp.TopLeft.Col) = .Recoveries(row1).v
+								If .Recoveries(row1) IsNot Nothing Then objects(cp.TopLeft.Row + row1, cp.TopLeft.Col) = .Recoveries(row1).v
 							Next row1
 						End With
 					End If
@@ -369,7 +384,7 @@ Namespace DataModel.Wrappers
 						With xmlInput.StructuralAnalysis
 							For i As Integer = 0 To .ONPSRDR.Length - 1
 								For j As Integer = 0 To .ONPSRDR(i).Length - 1
-									objects(cp.TopLeft.Row + i, cp.TopLeft.Col + j) = .ONPSRDR(i)(j).v
+									If .ONPSRDR(i)(j) IsNot Nothing Then objects(cp.TopLeft.Row + i, cp.TopLeft.Col + j) = .ONPSRDR(i)(j).v
 								Next j
 							Next i
 						End With
@@ -382,7 +397,7 @@ Namespace DataModel.Wrappers
 						With xmlInput.StructuralAnalysis
 							For i As Integer = 0 To .CRNSNERPB.Length - 1
 								For j As Integer = 0 To .CRNSNERPB(i).Length - 1
-									objects(cp.TopLeft.Row + i, cp.TopLeft.Col + j) = .CRNSNERPB(i)(j).v
+									If .CRNSNERPB(i)(j) IsNot Nothing Then objects(cp.TopLeft.Row + i, cp.TopLeft.Col + j) = .CRNSNERPB(i)(j).v
 								Next j
 							Next i
 						End With
