@@ -101,11 +101,11 @@ Namespace DataModel.Wrappers
                                 data(pair.TopLeft.Row + subcount, pair.TopLeft.Col + 0) = item.s1
                                 'description
 
-                                Dim NewCode = item.s2.ToLower.Trim()
+                                Dim NewCode = If(item.s2, "").ToLower.Trim()
                                 Dim bscny As String = ""
                                 ' The lookup key is s2 lowercased and trimmed, so keys in this
-                                ' dictionary must be in that form to match. s2 must be set for
-                                ' ToLower to run. On a match the replacement value is written;
+                                ' dictionary must be in that form to match. A missing s2 is
+                                ' looked up as an empty string. On a match the replacement value is written;
                                 ' otherwise s2 is written exactly as read, without lowercasing or
                                 ' trimming.
                                 If mapBusCountry_Sme.TryGetValue(NewCode, bscny) Then
@@ -673,7 +673,7 @@ Namespace DataModel.Wrappers
                         Dim tlxlPair As XlCoordinate = indPair.TopLeft
                         ' The range starts at the MapIndustryIN row and runs to LastCell. For
                         ' example, a top row of 3 and a last row of 103 gives 100 rows.
-                        b = topLeft_.Range.Offset(tlxlPair.Row, 0).Resize(coords_.LastCell.Row - tlxlPair.Row, coords_.LastCell.Col - coords_.FirstCell.Col)
+                        b = topLeft_.Range.Offset(tlxlPair.Row, 0).Resize(coords_.LastCell.Row - tlxlPair.Row, coords_.LastCell.Col - coords_.FirstCell.Col + 1)
                     End If
                     With b
                         .Interior.ColorIndex = vbExcel.XlColorIndex.xlColorIndexNone
