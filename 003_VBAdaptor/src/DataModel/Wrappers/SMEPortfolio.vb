@@ -148,7 +148,7 @@ Public Module SMEPortfolio
                     Next
                 ElseIf xmlInput.Ptfl.Asset IsNot Nothing Then 'in this situation the ptfl asset's may contain non corporate asset types
                     'find the corporate asset positions 
-                    Dim cllMap As New Dictionary(Of Long, Integer)
+                    Dim cllMap As New Dictionary(Of String, Integer)
                     Dim clistCnt As Long = 0
 
                     For Each a As IODataPtflAsset In xmlInput.Ptfl.Asset
@@ -156,10 +156,10 @@ Public Module SMEPortfolio
                         If a IsNot Nothing AndAlso a.AType IsNot Nothing AndAlso LTrim(LCase(a.AType.v)) = "corpsme" Then
 
                             If a.AID IsNot Nothing Then
-                                ' Dictionary.Add throws if two corpsme assets share an ID.
+                                ' A repeated ID keeps the count of its last occurrence.
                                 ' clistCnt counts every corpsme asset, including those without an
                                 ' ID.
-                                cllMap.Add(a.AID.v, CInt(clistCnt))
+                                cllMap(a.AID.v) = CInt(clistCnt)
 
                                 Dim ip As New IODataPtflAsst
 
@@ -1031,9 +1031,9 @@ Public Module SMEPortfolio
                     End If
 
                     .wal = 0
-                    ' wal is read as an integer and widened to Decimal.
-                    If GetObjectInt("SMEWeightedAverageMaturityOut", n, p, 0) Then
-                        .wal = CDec(n)
+                    ' wal is read as a decimal.
+                    If GetObjectDec("SMEWeightedAverageMaturityOut", s2, p, 0) Then
+                        .wal = CDec(s2)
                     End If
 
                     .pdm = 0
@@ -1293,7 +1293,7 @@ Public Module SMEPortfolio
                         ' r1 spans from the first asset-name row to the layout's last cell, and r4
                         ' covers the SMEAmortisationScheduleStart area.
                         r1 = topLeft_.Range.Offset(tl.Row, 0)
-                        r1 = r1.Resize(coords_.LastCell.Row - tl.Row, coords_.LastCell.Col - coords_.FirstCell.Col)
+                        r1 = r1.Resize(coords_.LastCell.Row - tl.Row, coords_.LastCell.Col - coords_.FirstCell.Col + 1)
                     End If
 
                     coord = coords_("SMEAmortisationScheduleStart")
@@ -1568,8 +1568,10 @@ Public Module SMEPortfolio
                 If GetObjectStr("SMEIssuerId", strCollatID, i, 0) And
                     GetObjectStr("SMECountry", strIssuerID, i, 0) Then
 
-                    ' Dictionary.Add throws on a repeated issuer ID.
-                    issuers_.Add(strCollatID, strIssuerID)
+                    ' A repeated issuer ID keeps the first row's country.
+                    If Not issuers_.ContainsKey(strCollatID) Then
+                        issuers_.Add(strCollatID, strIssuerID)
+                    End If
                 End If
 
             Next
