@@ -129,12 +129,18 @@ Public Class ValidationTests
         Dim first As Microsoft.Office.Interop.Excel.Range = ws.Range("SimParamFirstCell")
         Dim mode As Microsoft.Office.Interop.Excel.Range = ws.Range("SimParamDealMode").Offset(0, 1)
         Dim flag As Microsoft.Office.Interop.Excel.Range = ws.Range("SimParamLoadCorrelations").Offset(0, 1)
+        Dim goodFlag As Object = flag.Value
         mode.Value = "Sometimes"
         flag.Value = "Maybe"
         w.Refresh()
         Dim at As Func(Of Microsoft.Office.Interop.Excel.Range, String) = Function(c) (c.Row - first.Row) & "," & (c.Column - first.Column)
         Assert.Equal({at(mode), at(flag)}.OrderBy(Function(x) x), w.Validate().BadCells.Select(Function(c) c.Row & "," & c.Col).OrderBy(Function(x) x))
         Assert.Equal({at(flag)}, w.ValidateLoadingFlags().BadCells.Select(Function(c) c.Row & "," & c.Col))
+        ' Good flags pass while the evaluation date is not yet a date.
+        flag.Value = goodFlag
+        ws.Range("SimParamEvaluationDate").Offset(0, 1).Value = "soon"
+        w.Refresh()
+        Assert.Empty(w.ValidateLoadingFlags().BadCells)
     End Sub
 
 End Class

@@ -248,8 +248,8 @@ Public Module SimulationParams
         End Function
 
         ''' <summary>
-        ''' Checks only the two loading flags. SimPara is refreshed from the whole block once those
-        ''' flags pass.
+        ''' Checks only the two loading flags. Only those two flags are copied to SimPara once they
+        ''' pass.
         ''' </summary>
         Public Function ValidateLoadingFlags() As pvUtilities.ValidationErrorReport
             If (IsValidWrapper()) Then
@@ -257,7 +257,7 @@ Public Module SimulationParams
                 'some blocks HAVE Booleans (Boolean != Lookup options) while others are requiring text such as yes/no to translate through
                 Dim fatal As New Collection
                 ValidateLoadingFlagsHelper(fatal)
-                If fatal.Count = 0 Then updatedSimParaClass()
+                If fatal.Count = 0 Then updatedSimParaLoadingFlags()
                 Return New pvUtilities.ValidationErrorReport With {.SheetName = coords_.SheetName, .FirstCellName = coords_.FirstCellName, _
                     .BadCells = New List(Of PcmTypes.XlCoordinate)(pvUtilities.GetCoordsRelativeToCellA1(coords_.FirstCell, fatal))}
             Else
