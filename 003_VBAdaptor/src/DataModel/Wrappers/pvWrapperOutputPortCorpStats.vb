@@ -233,7 +233,7 @@ Public Module OutputCorpPortStats
                     If xmlInput.OutPortfolioStats.PtflCorp.TopOblgList IsNot Nothing Then
                         Dim largestObligor As Double
                         For Each sisPair In xmlInput.OutPortfolioStats.PtflCorp.TopOblgList
-                            If sisPair IsNot Nothing And sisPair.s IsNot Nothing Then
+                            If sisPair IsNot Nothing AndAlso sisPair.s IsNot Nothing Then
                                 largestObligor = Convert.ToDouble(sisPair.v)
                                 ' Dictionary.Add throws ArgumentException on a repeated obligor
                                 ' name, so each name may appear only once in TopOblgList.
@@ -266,6 +266,7 @@ Public Module OutputCorpPortStats
             If LrgOblgByNotnl.Count > 0 Then
 
                 TopOblgList = statGenerator.generateLargeOblgList(xmlInput, LrgOblgByNotnl)
+            End If
 
                 If TopOblgList.Count > 0 Then
                     ' Each obligor takes one row, in the order generateLargeOblgList returns them.
@@ -357,7 +358,7 @@ Public Module OutputCorpPortStats
                             For Each countryPair In xmlInput.OutPortfolioStats.PtflCorp.CountryDistrib
                                 ' Zero and negative shares are skipped, and the rows that remain
                                 ' are packed with no gaps.
-                                If countryPair IsNot Nothing And countryPair.v > 0 Then
+                                If countryPair IsNot Nothing AndAlso countryPair.v > 0 Then
                                     cache(coordLast.TopLeft.Row + rowCntr, coordLast.TopLeft.Col + 0) = countryPair.s
                                     cache(coordLast.TopLeft.Row + rowCntr, coordLast.TopLeft.Col + 1) = countryPair.v
                                     cache(coordLast.TopLeft.Row + rowCntr, coordLast.TopLeft.Col + 2) = countryPair.ss
@@ -371,7 +372,7 @@ Public Module OutputCorpPortStats
                         coordLast = coords_("OutStatCorpSectorDistStart")
                         If xmlInput.OutPortfolioStats.PtflCorp.SubSectorDist IsNot Nothing Then
                             For Each subSectorPair In xmlInput.OutPortfolioStats.PtflCorp.SubSectorDist
-                                If subSectorPair IsNot Nothing And subSectorPair.v > 0 Then
+                                If subSectorPair IsNot Nothing AndAlso subSectorPair.v > 0 Then
                                     cache(coordLast.TopLeft.Row + rowCntr, coordLast.TopLeft.Col + 0) = subSectorPair.s
                                     cache(coordLast.TopLeft.Row + rowCntr, coordLast.TopLeft.Col + 1) = subSectorPair.v
                                     cache(coordLast.TopLeft.Row + rowCntr, coordLast.TopLeft.Col + 2) = subSectorPair.ss
@@ -437,7 +438,7 @@ Public Module OutputCorpPortStats
                                 ' pairs whose key already has a row, so their rating cells stay
                                 ' empty.
                                 If rowCntr < 500 Then  'only take 500 countrysector combinations for heatMap in excel chart, for padding with repeat
-                                    If sectorNumPair IsNot Nothing And sectorNumPair.v > 0 Then
+                                    If sectorNumPair IsNot Nothing AndAlso sectorNumPair.v > 0 Then
                                         Dim coordRow As Long = 0
 
                                         ' A key seen before reuses its row, so each rating of one
@@ -530,7 +531,9 @@ Public Module OutputCorpPortStats
                                 'Write out the WAFloor values
                                 If Not .WAAssetFloorDist Is Nothing Then
                                     For rowCntr = 0 To .WAAssetFloorDist.Length - 1
-                                        cache(coordLast.TopLeft.Row + rowCntr, coordLast.TopLeft.Col + 0) = .WAFloatingRateMarginDist(rowCntr).s
+                                        If .WAFloatingRateMarginDist IsNot Nothing AndAlso rowCntr < .WAFloatingRateMarginDist.Length Then
+                                            cache(coordLast.TopLeft.Row + rowCntr, coordLast.TopLeft.Col + 0) = .WAFloatingRateMarginDist(rowCntr).s
+                                        End If
                                         cache(coordLast.TopLeft.Row + rowCntr, coordLast.TopLeft.Col + 5) = .WAAssetFloorDist(rowCntr).dfirst
                                         cache(coordLast.TopLeft.Row + rowCntr, coordLast.TopLeft.Col + 6) = .WAAssetFloorDist(rowCntr).dsecond
                                     Next
@@ -567,7 +570,9 @@ Public Module OutputCorpPortStats
                                     ' pinned at 18, lands 17 columns right of the time label.
                                     ' WriteToXML reads these columns back with the rating name
                                     ' taken from the header row above.
-                                    cache(coordLast.TopLeft.Row + rowSectorIdx, coordLast.TopLeft.Col + ratingIdxRec - 1) = recPair.v ' save rating as index, adjust by idx-1 so we dont break other charts? they start at 1?
+                                    If ratingIdxRec > 1 Then
+                                        cache(coordLast.TopLeft.Row + rowSectorIdx, coordLast.TopLeft.Col + ratingIdxRec - 1) = recPair.v ' save rating as index, adjust by idx-1 so we dont break other charts? they start at 1?
+                                    End If
                                 Next
                             End If
                         End If
@@ -583,9 +588,11 @@ Public Module OutputCorpPortStats
                     ' below build them again from the new counts. Chart objects cannot be removed
                     ' while the sheet is protected, so the unprotect and protect calls must wrap
                     ' this loop.
-                    For Each ch In pas.ChartObjects()
+                    Dim chObjs As Excel.ChartObjects = CType(pas.ChartObjects(), Excel.ChartObjects)
+                    For chIdx As Integer = chObjs.Count To 1 Step -1
+                        ch = CType(chObjs.Item(chIdx), Excel.ChartObject)
                         If ch IsNot Nothing Then
-                            ch.Cut()
+                            ch.Delete()
                         End If
                     Next
 
@@ -612,7 +619,6 @@ Public Module OutputCorpPortStats
                     ' here, or the next call would add to this call's count.
                     amoRngXCnt = 0
                 End If
-            End If
 
         End Sub
 
@@ -809,12 +815,12 @@ Public Module OutputCorpPortStats
 
             'recovery timing0
             coordLast = coords_("OutStatCorpRecoveryTimeRatingDistStart")
-            ' No +1 here, so with a 10-row, 20-column range, rows 0 to 8 and columns 1 to 19 are
-            ' read.
+            ' With a 10-row, 20-column range, rows 0 to 9 and columns 1 to 19 are read; column 0
+            ' holds the time label.
             Dim rowCntRecoveryTiming = coordLast.BottomRight.Row - coordLast.TopLeft.Row
             Dim colCntRecoveryTiming As Integer = coordLast.BottomRight.Col - coordLast.TopLeft.Col
             Dim recPairs As List(Of pvXML.SISPair) = New List(Of pvXML.SISPair)
-            For obrggX As Integer = 0 To (rowCntRecoveryTiming - 1)
+            For obrggX As Integer = 0 To rowCntRecoveryTiming
                 For obrggY As Integer = 0 To (colCntRecoveryTiming - 1)
                     If GetObjectDec("OutStatCorpRecoveryTimeRatingDistStart", val, obrggX, obrggY + 1) Then
                         Dim sisPair As pvXML.SISPair = New pvXML.SISPair
