@@ -385,6 +385,7 @@ Partial Public Module globalData
                 ' its result minus 1 is the tag length: "@DOUBLE_2D_ARRAY,x" gives 17 - 1 = 16
                 ' characters, the whole tag.
                 metadata = tmpstream.ReadLine()
+                tmpstream.Close()
 
                 ' get file type
 
@@ -427,6 +428,7 @@ Partial Public Module globalData
             Dim tmpVec2 As List(Of Decimal)
             Dim tmpstream As IO.StreamReader
             tmpstream = IO.File.OpenText(pathAndFileName)
+            Using tmpstream
 
             reg = ""
 
@@ -439,6 +441,7 @@ Partial Public Module globalData
                 End If
 
             End While
+            End Using
 
             ' Add, not assignment: a name that is already cached raises ArgumentException. The Get
             ' functions reach this only when the name is absent.
@@ -459,6 +462,7 @@ Partial Public Module globalData
             Dim indecs As List(Of Decimal)
             Dim tmpstream As IO.StreamReader
             tmpstream = IO.File.OpenText(pathAndFileName)
+            Using tmpstream
 
             reg = ""
 
@@ -471,6 +475,7 @@ Partial Public Module globalData
                     tmpDict.Add(CLng(longIndex), indecs)
                 End If
             End While
+            End Using
 
             longIndVectors_.Add(fName, tmpDict)
 
@@ -489,6 +494,7 @@ Partial Public Module globalData
             Dim indecs As List(Of Decimal)
             Dim tmpstream As IO.StreamReader
             tmpstream = IO.File.OpenText(pathAndFileName)
+            Using tmpstream
 
             reg = ""
 
@@ -501,6 +507,7 @@ Partial Public Module globalData
                     tmpDict.Add(indexName, indecs)
                 End If
             End While
+            End Using
 
             namedVectors_.Add(fName, tmpDict)
 
