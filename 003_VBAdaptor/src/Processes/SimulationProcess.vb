@@ -248,9 +248,10 @@ Namespace Processes
 
             'Setting the directory so that the dll can find external reference data 
             Dim vbapath As String = Directory.GetCurrentDirectory
-            ' This changes the process-wide current directory. It is restored only at the end of
-            ' the method, so an exception from the DLL call or the XML load leaves it at dllPath.
+            ' This changes the process-wide current directory. It is restored in the Finally block
+            ' at the end of the method, also when the DLL call or the XML load throws.
             Directory.SetCurrentDirectory(dllPath)
+            Try
 
             'create temp named xml for processing
             Dim xmlFN As String = System.Environment.GetFolderPath(Environment.SpecialFolder.LocalApplicationData)
@@ -302,8 +303,10 @@ Namespace Processes
             Dim fi2 As New FileInfo((xmlFN & "\" & "aResult.csv"))
             fi2.Delete()
 
+            Finally
             'Resetting the directory to the original state before launching dll
             Directory.SetCurrentDirectory(vbapath)
+            End Try
 
         End Sub
 
@@ -1009,6 +1012,7 @@ Namespace Processes
             ' Making life easier for pulling out the data
             ' Get all the stats together
             Dim data As OrderedDictionary = getStats()
+            If data Is Nothing Then data = New OrderedDictionary
 
             ' Takes the longest stats group, so rows continue until both the rating scenarios and
             ' every group run out. Count is late-bound on the Object value.
@@ -1029,7 +1033,7 @@ Namespace Processes
             ' Now add the RMs if they are there
             If Not pcmIODataXML_.OutRiskMeasures Is Nothing Then
                 Dim totalLen As Long = Math.Max(maxnum, pcmIODataXML_.ForeclosedOutRiskMeasures.RatScenOut.Length)
-                For count As Long = 0 To totalLen
+                For count As Long = 0 To totalLen - 1
 
                     If (count < pcmIODataXML_.ForeclosedOutRiskMeasures.RatScenOut.Length) Then
 
@@ -1095,6 +1099,7 @@ Namespace Processes
         ''' </summary>
         Public Overridable Function RunSMESA() As List(Of pvUtilities.ValidationErrorReport)
 
+            If smesaWrapper_ Is Nothing Then Return New List(Of pvUtilities.ValidationErrorReport)()
             smesaWrapper_.Refresh()
             smesaWrapper_.ClearColours()
 
@@ -1121,7 +1126,7 @@ Namespace Processes
         ''' </summary>
         Public Overridable Function GenerateCFInputsSME() As List(Of pvUtilities.ValidationErrorReport)
             'Reading the stats data to xml
-            If (wrappers_.Item(ExcelWrappers.OutputSimulationSummary) IsNot Nothing) Then
+            If (GetWrapper(ExcelWrappers.OutputSimulationSummary) IsNot Nothing) Then
                 Dim outputSimSummary As OutputSimulationSummary.pvWrapperOutputSimulationSummary = Nothing
                 Dim outputSMEPortStats As OutputSMEPortStats.pvWrapperOutputPortSMEStates = Nothing
 
@@ -1129,7 +1134,7 @@ Namespace Processes
                 wrappers_.TryGetValue(ExcelWrappers.OutputSMEPortStats, outputSMEPortStats)
 
 
-                outputSMEPortStats.Refresh()
+                If outputSMEPortStats IsNot Nothing Then outputSMEPortStats.Refresh()
 
                 outputSimSummary.Refresh()
                 outputSimSummary.ClearColours()
@@ -1155,7 +1160,7 @@ Namespace Processes
 
         Public Overridable Function GenerateCFInputsCLO(isUS As Boolean) As List(Of pvUtilities.ValidationErrorReport)
             'Reading the stats data to xml
-            If (wrappers_.Item(ExcelWrappers.OutputSimulationSummary) IsNot Nothing) Then
+            If (GetWrapper(ExcelWrappers.OutputSimulationSummary) IsNot Nothing) Then
                 Dim outputSimSummary As OutputSimulationSummary.pvWrapperOutputSimulationSummary = Nothing
                 Dim outputCorpPortStats As OutputCorpPortStats.pvWrapperOutputPortCorpStats = Nothing
 
@@ -1164,7 +1169,7 @@ Namespace Processes
                 wrappers_.TryGetValue(ExcelWrappers.OutputCorpPortStats, outputCorpPortStats)
 
 
-                outputCorpPortStats.Refresh()
+                If outputCorpPortStats IsNot Nothing Then outputCorpPortStats.Refresh()
                 outputSimSummary.Refresh()
                 outputSimSummary.ClearColours()
 
@@ -1190,7 +1195,7 @@ Namespace Processes
         ''' from the static XML are then applied and published back.
         ''' </summary>
         Public Overridable Function LoadAssumptionsCLO() As List(Of pvUtilities.ValidationErrorReport)
-            If (wrappers_.Item(ExcelWrappers.OutputSimulationSummary) IsNot Nothing) Then
+            If (GetWrapper(ExcelWrappers.OutputSimulationSummary) IsNot Nothing) Then
                 Dim outputSimSummary As OutputSimulationSummary.pvWrapperOutputSimulationSummary = Nothing
 
                 wrappers_.TryGetValue(ExcelWrappers.OutputSimulationSummary, outputSimSummary)
@@ -1207,7 +1212,7 @@ Namespace Processes
         ''' the Structural Analysis sheet.
         ''' </summary>
         Public Overridable Function LoadAssumptionsSA() As List(Of pvUtilities.ValidationErrorReport)
-            If (wrappers_.Item(ExcelWrappers.OutputSimulationSummary) IsNot Nothing) Then
+            If (GetWrapper(ExcelWrappers.OutputSimulationSummary) IsNot Nothing AndAlso smesaWrapper_ IsNot Nothing) Then
                 smesaWrapper_.Refresh()
                 smesaWrapper_.ClearColours()
                 smesaWrapper_.ReadStaticXML(pcmIODataXMLStatic_)
@@ -1217,7 +1222,7 @@ Namespace Processes
         End Function
 
         Public Overridable Function LoadAssumptionsSME() As List(Of pvUtilities.ValidationErrorReport)
-            If (wrappers_.Item(ExcelWrappers.OutputSimulationSummary) IsNot Nothing) Then
+            If (GetWrapper(ExcelWrappers.OutputSimulationSummary) IsNot Nothing) Then
                 Dim outputSimSummary As OutputSimulationSummary.pvWrapperOutputSimulationSummary = Nothing
 
                 wrappers_.TryGetValue(ExcelWrappers.OutputSimulationSummary, outputSimSummary)
