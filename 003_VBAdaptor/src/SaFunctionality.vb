@@ -353,7 +353,9 @@ Public Class SaFunctionality
                     ' give 0.048 and a ratio of 100/150.
                     retVal("WA Fixed Rate")(c) /= fixedBalance
                 End If
-                retVal("Fixed Class Ratio")(c) /= retVal("Current Balance")(c)
+                If retVal("Current Balance")(c) <> 0 Then
+                    retVal("Fixed Class Ratio")(c) /= retVal("Current Balance")(c)
+                End If
             Next
             Return retVal
         End With
