@@ -274,6 +274,10 @@ Partial Public Class pvApp
 
         Catch _ex As Exception
 
+            If m_xlApp IsNot Nothing Then
+                m_xlApp.DisplayAlerts = True
+            End If
+
             ' A cancelled selection dialog skips the report and the message to the host but still
             ' disposes and rethrows.
             If _ex.Message = "Form_Close" Then
@@ -337,10 +341,9 @@ Partial Public Class pvApp
                         m_pvBar.Delete()
                         m_pvBar = Nothing
 
-                        If m_logout IsNot Nothing Then
-                            m_logout.Close()
-                        End If
-
+                    End If
+                    If m_logout IsNot Nothing Then
+                        m_logout.Close()
                     End If
                     ' Close the file which is opened in readonly mode
                     If m_closedByUser = False And m_wkbk IsNot Nothing Then
@@ -506,7 +509,7 @@ Partial Public Class pvApp
         m_closedByUser = True
 
         For Each _ctrl As CommandBarControl In m_xlApp.CommandBars.FindControls(Id:=809)
-            _ctrl.Enabled = False
+            _ctrl.Enabled = True
         Next
         For Each _ctrl As CommandBarControl In m_xlApp.CommandBars.FindControls(Id:=22)
             _ctrl.Enabled = True
