@@ -458,22 +458,16 @@ Module pvStandardOut
         ' a_notesRating comes from Range.Value, so its rows run from 1 to m. The result is
         ' zero-based with m entries.
         Dim m As Integer = UBound(a_notesRating, 1)
-        Dim N As Integer = UBound(a_FitchRatings, 1)
-
-        ' checking part...
-        If m > N Then
-            Throw New ArgumentException("input data wrong size")
-        End If
 
         Dim notesIndex(m - 1) As Integer
         Try
             For i As Integer = 1 To m
                 ' 200 marks a rating with no match; the caller tests for exactly this value.
                 notesIndex(i - 1) = 200
-                ' Only a_FitchRatings(0) through a_FitchRatings(UBound - 2) are compared, and j is
-                ' returned 1-based. The first match wins, so a duplicated rating maps to its
-                ' lowest index. Example: a match at a_FitchRatings(1) gives 2.
-                For j As Integer = 1 To UBound(a_FitchRatings) - 1
+                ' Every entry of a_FitchRatings is compared, and j is returned 1-based. The first
+                ' match wins, so a duplicated rating maps to its lowest index. Example: a match at
+                ' a_FitchRatings(1) gives 2.
+                For j As Integer = 1 To UBound(a_FitchRatings) + 1
                     ' An empty cell arrives as Nothing, and ToString on it throws.
                     If (a_notesRating(i, 1).ToString = a_FitchRatings(j - 1)) Then
                         notesIndex(i - 1) = j
@@ -564,7 +558,14 @@ Module pvStandardOut
             With _output
                 ' This reads from Notes_RatingStart down to the last filled cell of its contiguous
                 ' block.
-                Dim notesRatingList As Object(,) = .Range(.Range("Notes_RatingStart"), .Range("Notes_RatingStart").End(Excel.XlDirection.xlDown)).Value
+                Dim startCell As Excel.Range = .Range("Notes_RatingStart")
+                Dim notesRatingList As Object(,)
+                If startCell.Offset(1, 0).Value Is Nothing Then
+                    notesRatingList = CType(Array.CreateInstance(GetType(Object), New Integer() {1, 1}, New Integer() {1, 1}), Object(,))
+                    notesRatingList(1, 1) = startCell.Value
+                Else
+                    notesRatingList = .Range(startCell, startCell.End(Excel.XlDirection.xlDown)).Value
+                End If
 
                 ' get list of all rating numbers, 200 if not found. 
                 Dim NotesRatingNumber() As Integer = getNotesRatingNumber(notesRatingList, _Fitch)
