@@ -39,7 +39,7 @@ Public Class VersionCheckTests
     <Theory>
     <InlineData("MODEL_ID|VERSION|NAME;1662|7.1.0|PCM;1662|7.2.0|PCM;3625|7.3.0|ResiEMEA", "7.2.0", False)>
     <InlineData("MODEL_ID|VERSION|NAME;1662|7.1.0|PCM;1662|7.2.0|PCM;3625|7.3.0|ResiEMEA", "7.3.0", True)>
-    <InlineData("MODEL_ID|VERSION|NAME;1662|7.1.0;1662|7.2.0|PCM", "7.1.0", True)>
+    <InlineData("MODEL_ID|VERSION|NAME;1662|7.1.0;1662|7.2.0|PCM", "7.1.0", False)>
     <InlineData("MODEL_ID|RELEASE|NAME;1662|7.1.0|PCM", "7.2.0", False)>
     <InlineData("MODEL_ID|VERSION|NAME;3625|7.3.0|ResiEMEA", "7.2.0", False)>
     Public Sub WarnsOnlyWhenTheServiceListsOtherVersions(rows As String, version As String, warns As Boolean)

@@ -79,7 +79,8 @@ Public Module pvUtilities
     Dim wkbk As Microsoft.Office.Interop.Excel.Workbook = Nothing
     Try
       If Not _xlApp Is Nothing Then
-        For Each wkbk In _xlApp.Workbooks
+        For i As Integer = _xlApp.Workbooks.Count To 1 Step -1
+          wkbk = _xlApp.Workbooks.Item(i)
           CloseWkbk(_saveFlag, wkbk)
         Next
       End If
@@ -225,7 +226,7 @@ Public Module pvUtilities
     Dim rngVals((ubound1 - lbound1), (ubound2 - lbound2)) As T
     For i As Integer = 0 To ubound1 - lbound1
       For j As Integer = 0 To ubound2 - lbound2
-        Dim val As Object = _obj(i + lbound1, j + lbound1)
+        Dim val As Object = _obj(i + lbound1, j + lbound2)
         ' Excel returns Nothing for empty cells. They get _emptyValue before the conversion to T.
         ' A value that cannot be converted to T throws.
         If val Is Nothing Then
@@ -1839,15 +1840,20 @@ Public Module pvUtilities
 #Region "procedure to delete an excel worksheet - Used during premodel jobs (ReportingOnInstrument)"
     Public Function DeleteExcelWkSheetNames(ByRef _wkbk As Microsoft.Office.Interop.Excel.Workbook, ByVal _wksheetName As String) As Boolean
 
-        For Each product As Microsoft.Office.Interop.Excel.Name In _wkbk.Names
-            ' Substring match on the refers-to text: deleting "Data" also removes names whose
-            ' formula contains "Data2" or mentions "Data" anywhere.
-            If (product.Value.ToString().Contains(_wksheetName)) Then
+        For i As Integer = _wkbk.Names.Count To 1 Step -1
+            Dim product As Microsoft.Office.Interop.Excel.Name = _wkbk.Names.Item(i)
+            ' Matches a sheet reference in the refers-to text, such as Data!A1 or 'My Data'!A1.
+            If RefersToSheet(product.Value.ToString(), _wksheetName) Then
                 product.Delete()
             End If
         Next
         Return True
 
+    End Function
+
+    Private Function RefersToSheet(ByVal _refersTo As String, ByVal _sheetName As String) As Boolean
+        Dim quoted As String = "'" & _sheetName.Replace("'", "''") & "'"
+        Return System.Text.RegularExpressions.Regex.IsMatch(_refersTo, "(^|[^\w.'])(" & System.Text.RegularExpressions.Regex.Escape(quoted) & "|" & System.Text.RegularExpressions.Regex.Escape(_sheetName) & ")!")
     End Function
 #End Region
 #Region "routine to ask for xml files from local directory"
@@ -2145,6 +2151,7 @@ Public Module pvUtilities
         Catch ex As Exception
             Throw ex
         Finally
+            fd.Dispose()
             ReleaseAnyComObject(fd)
         End Try
         Return result
@@ -2284,7 +2291,7 @@ Public Module pvUtilities
 
             ' Counts consecutive non-Nothing cells down crd's column from crd's row and stops at
             ' the first Nothing. A Nothing crd gives 0.
-            While result <= lenFirstDim
+            While crd.Row + result < lenFirstDim
                 If (dataIn(crd.Row + result, crd.Col) Is Nothing) Then
                     Exit While
                 End If
@@ -2295,12 +2302,12 @@ Public Module pvUtilities
     End Function
 
     Public Function DictValueSortDesc(ByVal SourceDictionary As Dictionary(Of VBAdaptor.pvXML.IODataPtflAsst, Double)) As Dictionary(Of VBAdaptor.pvXML.IODataPtflAsst, Double)
-        ' This is the caller's dictionary, not a copy. The loop removes every entry, so
-        ' SourceDictionary is empty when this returns.
-        Dim workSourceDictionary As Dictionary(Of VBAdaptor.pvXML.IODataPtflAsst, Double) = SourceDictionary
+        ' A working copy of the caller's dictionary. The loop removes every entry from the copy,
+        ' so SourceDictionary keeps its entries.
+        Dim workSourceDictionary As New Dictionary(Of VBAdaptor.pvXML.IODataPtflAsst, Double)(SourceDictionary)
         Dim OrderedDictionary As New Dictionary(Of VBAdaptor.pvXML.IODataPtflAsst, Double)
         Dim selectedKey As VBAdaptor.pvXML.IODataPtflAsst = Nothing
-        Dim highValue As Double = 0
+        Dim highValue As Double = Double.NegativeInfinity
         While workSourceDictionary.Keys.Count > 0
             For Each kvp In workSourceDictionary
                 ' Selection sort, O(n²). Each pass takes the largest remaining value. With >=, a
@@ -2312,7 +2319,7 @@ Public Module pvUtilities
             Next
             OrderedDictionary.Add(selectedKey, highValue)
             workSourceDictionary.Remove(selectedKey)
-            highValue = 0
+            highValue = Double.NegativeInfinity
         End While
         Return OrderedDictionary
     End Function
@@ -2454,8 +2461,8 @@ Public Module pvUtilities
             End If
         Next
         For Each mapGeoArea As KeyValuePair(Of Int32, String) In LstPostcode
-            ' The aPostcodeToGeoRegion value is used directly as a key into the geo-area list.
-            PCMScriptParameters.Add(New Tuple(Of String, String, String)(country, mapGeoArea.Value, LstGeoArea(CInt(IODpostcodeToGeoRegion(mapGeoArea.Key)))))
+            ' Postcode id to region id, then region id to area id, then area name.
+            PCMScriptParameters.Add(New Tuple(Of String, String, String)(country, mapGeoArea.Value, LstGeoArea(CInt(IODgeoRegionToResiGeoArea(CInt(IODpostcodeToGeoRegion(mapGeoArea.Key)))))))
         Next
         Return PCMScriptParameters
 
@@ -2495,9 +2502,9 @@ Public Module pvUtilities
                 ' text is skipped as well.
                 If lines.IndexOf(line) <> 0 Then
                     Dim cSetting As New List(Of String)(line.Split(Chr(9)))
-                    ' A row is kept only when it has at least one column after the version column.
+                    ' A row is kept only when it reaches the version column.
                     ' Shorter rows are dropped without notice.
-                    If (cSetting.Count - 1) > vIdx Then
+                    If cSetting.Count > vIdx Then
                         vers.Add(cSetting.Item(vIdx))
                     End If
                 End If

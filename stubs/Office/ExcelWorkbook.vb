@@ -45,6 +45,13 @@ Namespace Microsoft.Office.Interop.Excel
       End Get
     End Property
 
+    ''' <summary>An open workbook by its 1-based position; a missing one throws COMException.</summary>
+    Public Function Item(Index As Object) As Workbook
+      Dim i As Integer = CInt(Index)
+      If i < 1 OrElse i > List.Count Then Throw Fail("Invalid index.")
+      Return List(i - 1)
+    End Function
+
     Public Function GetEnumerator() As IEnumerator Implements IEnumerable.GetEnumerator
       Return List.ToArray().GetEnumerator()
     End Function
