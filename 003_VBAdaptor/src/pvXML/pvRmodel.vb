@@ -62,7 +62,7 @@ Public Module xmlUtils
             ' at every position.
             If s.Length > 0 Then
                 If strRet.Contains(s) Then
-                    strRet = _in.Remove(Trim(LCase(_in)).IndexOf(s), s.Length)
+                    strRet = strRet.Remove(strRet.IndexOf(s), s.Length)
                 End If
             End If
         Next
@@ -157,25 +157,25 @@ Public Module xmlUtils
                 If strSep.Count >= 14 Then Double.TryParse(strSep(12), l.rr1a)
                 If strSep.Count >= 15 Then Double.TryParse(strSep(13), l.rr3b)
                 If strSep.Count >= 16 Then Double.TryParse(strSep(14), l.rr2b)
-                If strSep.Count >= 17 Then Double.TryParse(strSep(15), l.rr1b)
-                If strSep.Count >= 18 Then Double.TryParse(strSep(16), l.rrbs)
-                If strSep.Count >= 19 Then Double.TryParse(strSep(17), l.wal)
-                If strSep.Count >= 20 Then l.ze = strSep(18)
+                If strSep.Count >= 16 Then Double.TryParse(strSep(15), l.rr1b)
+                If strSep.Count >= 17 Then Double.TryParse(strSep(16), l.rrbs)
+                If strSep.Count >= 18 Then Double.TryParse(strSep(17), l.wal)
+                If strSep.Count >= 19 Then l.ze = strSep(18)
             Case Else
                 If strSep.Count >= 1 Then l.AID = strSep(0)
-                If strSep.Count >= 3 Then l.AType = strSep(1)
-                If strSep.Count >= 4 Then Double.TryParse(strSep(2), l.el)
-                If strSep.Count >= 5 Then l.ind = strSep(3)
-                If strSep.Count >= 6 Then l.ocs = strSep(4)
-                If strSep.Count >= 7 Then Double.TryParse(strSep(5), l.pd10y)
-                If strSep.Count >= 8 Then Double.TryParse(strSep(6), l.pd1y)
-                If strSep.Count >= 9 Then Double.TryParse(strSep(7), l.pdm)
-                If strSep.Count >= 10 Then Double.TryParse(strSep(8), l.pdwal)
-                If strSep.Count >= 11 Then l.ra = strSep(9)
-                If strSep.Count >= 12 Then Double.TryParse(strSep(10), l.rr3a)
-                If strSep.Count >= 13 Then Double.TryParse(strSep(11), l.rrbs)
-                If strSep.Count >= 14 Then Double.TryParse(strSep(12), l.wal)
-                If strSep.Count >= 15 Then l.ze = strSep(13)
+                If strSep.Count >= 2 Then l.AType = strSep(1)
+                If strSep.Count >= 3 Then Double.TryParse(strSep(2), l.el)
+                If strSep.Count >= 4 Then l.ind = strSep(3)
+                If strSep.Count >= 5 Then l.ocs = strSep(4)
+                If strSep.Count >= 6 Then Double.TryParse(strSep(5), l.pd10y)
+                If strSep.Count >= 7 Then Double.TryParse(strSep(6), l.pd1y)
+                If strSep.Count >= 8 Then Double.TryParse(strSep(7), l.pdm)
+                If strSep.Count >= 9 Then Double.TryParse(strSep(8), l.pdwal)
+                If strSep.Count >= 10 Then l.ra = strSep(9)
+                If strSep.Count >= 11 Then Double.TryParse(strSep(10), l.rr3a)
+                If strSep.Count >= 12 Then Double.TryParse(strSep(11), l.rrbs)
+                If strSep.Count >= 13 Then Double.TryParse(strSep(12), l.wal)
+                If strSep.Count >= 14 Then l.ze = strSep(13)
 
         End Select
 
