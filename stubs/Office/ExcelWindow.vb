@@ -137,6 +137,8 @@ Namespace Microsoft.Office.Interop.Excel
       Dim used As Area = sheet_.UsedArea()
       Dim cols As Integer = Math.Max(used.C2, sheet_.Selection.C1), rows As Integer = Math.Max(used.R2, sheet_.Selection.R1)
       ' Mono drops rows, and columns from each row, one at a time: a long sheet's rows go at once
+      ' Mono keeps the current cell's column when the columns go, past a narrower sheet's end
+      If grid_.ColumnCount > cols Then grid_.CurrentCell = Nothing
       If grid_.RowCount > rows OrElse grid_.ColumnCount <> cols Then grid_.Rows.Clear()
       If grid_.ColumnCount <> cols Then
         grid_.ColumnCount = cols
