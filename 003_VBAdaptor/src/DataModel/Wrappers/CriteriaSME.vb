@@ -152,11 +152,11 @@ Namespace DataModel.Wrappers
             Public Sub ReadCSV(pathAndFileName As String, ByRef data(,) As Object, coords As VBAdaptor.PcmTypes.CoordinatePair, ByRef selectIdxList As List(Of Integer))
                 If IO.File.Exists(pathAndFileName) Then
                     ' Read lines 
-                    Dim lines() As String = IO.File.ReadAllText(pathAndFileName).TrimEnd.Split(Environment.NewLine)
+                    Dim lines() As String = IO.File.ReadAllText(pathAndFileName).Split(Environment.NewLine)
 
                     Dim cells() As String
                     Dim idx As Integer = 1
-                    For rowIdx As Integer = 0 To Math.Max(UBound(lines), 0)
+                    For rowIdx As Integer = 0 To UBound(lines)
 
                         cells = lines(rowIdx).Trim.Split(",")
                         If cells(0).Length = 0 Then Continue For
