@@ -300,6 +300,8 @@ Public Class RunJobsTests
         Dim amortisation As Excel.Range = m.Sheet("ABS Portfolio").Range("ABSAmortisationStart").Offset(1, 1)
         amortisation.Value = Nothing
         amortisation.Offset(0, 1).Value = 0.5
+        ' every one of the 1000 default-count rows filled
+        m.Sheet("Distribution Outputs").Range("out_number").Offset(1, 1).Resize(1000, 1).Value = 0.001
         Dim saved As String = Save("Save portfolio", "SaveAs .xml", "example.xml")
         Dim text As String = File.ReadAllText(saved)
         Assert.Contains("<OutRiskMeasures>", text)
@@ -314,6 +316,7 @@ Public Class RunJobsTests
         Assert.NotNull(Cell("Corporate Portfolio", "CorpAssetId", 1))
         Assert.Equal({Nothing, 0.5}, {amortisation.Value, amortisation.Offset(0, 1).Value})
         Assert.Equal(mean, RiskMeasure(17))
+        Assert.Equal(0.001, CDbl(Cell("Distribution Outputs", "out_number", 1000, 1)))
         Assert.True(CDbl(Cell("Corp Stats", "OutStatCorpPtflPropsStart", 0, 1)) > 0)
         ' The same but for the case of the n/a placeholders and an empty attribute left out.
         Dim again As String = File.ReadAllText(Save("Save portfolio", "SaveAs .xml", "again.xml"))

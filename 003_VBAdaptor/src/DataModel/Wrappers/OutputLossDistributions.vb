@@ -47,10 +47,10 @@ Public Module OutputLossDistributions
             count = 0
 
             rngAddress = coords_.Item("out_number")
-            ' The list is written only when it has fewer entries than BottomRight.Row minus
-            ' TopLeft.Row. A longer list leaves the default-count cells unchanged.
+            ' The list is written only when it fits the range's rows (bounds inclusive). A longer
+            ' list leaves the default-count cells unchanged.
             If xmlInput.OutDistributionDefaultNum IsNot Nothing AndAlso
-                xmlInput.OutDistributionDefaultNum.Count < rngAddress.BottomRight.Row - rngAddress.TopLeft.Row Then
+                xmlInput.OutDistributionDefaultNum.Count <= rngAddress.BottomRight.Row - rngAddress.TopLeft.Row + 1 Then
                 For Each item As Pair In xmlInput.OutDistributionDefaultNum
                     ' Nothing entries are skipped without advancing count, so the remaining pairs
                     ' fill consecutive rows with no gaps.
