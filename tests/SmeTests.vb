@@ -146,6 +146,9 @@ Public Class SmeTests
     Public Sub ExampleSmePortfolioValidatesRunsSavesAndLoads()
         model.Sheet("Simulation Parameters").Range("SimParamEvaluationDate").Offset(0, 1).Value = New Date(2024, 6, 28)
         model.Press("Portfolio", "Example portfolios")
+        ' a lender label repeated with a trailing space
+        Dim collateral = model.Sheet("SME Ptfl Mapping").Range("MapCltTypeIN")
+        collateral.Offset(5, 0).Resize(1, 2).Value = {"Other ", "Other"}
         model.Press(Nothing, "Validate")
         model.Press("Run", "Run simulation")
         Assert.Empty(model.Messages)

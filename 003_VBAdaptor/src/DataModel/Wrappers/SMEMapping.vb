@@ -209,14 +209,13 @@ Namespace DataModel.Wrappers
                     Dim valueIn As String = ""
                     If Me.GetObjectStr("MapIndustryIN", valueIn, i, 0) Then
                         If Me.GetObjectStr("MapIndustryGallemex", valueGallemex, i, 0) Then
-                            ' Dictionary.Add throws ArgumentException on a repeated key. Lender
-                            ' labels must therefore be unique within each table; a duplicate stops
-                            ' the method, and later tables are not stored. Rows with no readable
-                            ' input label are skipped. A missing standard category is stored as an
-                            ' empty string.
-                            localMapIndustry.Add(valueIn, valueGallemex)
+                            ' Labels are read trimmed, so one repeated with a trailing space
+                            ' takes the later row's category. Rows with no readable input label
+                            ' are skipped. A missing standard category is stored as an empty
+                            ' string.
+                            localMapIndustry(valueIn) = valueGallemex
                         Else
-                            localMapIndustry.Add(valueIn, "")
+                            localMapIndustry(valueIn) = ""
                         End If
                     End If
                 Next
@@ -230,9 +229,9 @@ Namespace DataModel.Wrappers
                     Dim valueIn As String = ""
                     If Me.GetObjectStr("MapCltTypeIN", valueIn, i, 0) Then
                         If Me.GetObjectStr("MapCltTypeGallemex", valueGallemex, i, 0) Then
-                            localMapCltType.Add(valueIn, valueGallemex)
+                            localMapCltType(valueIn) = valueGallemex
                         Else
-                            localMapCltType.Add(valueIn, "")
+                            localMapCltType(valueIn) = ""
                         End If
                     End If
                 Next
@@ -246,9 +245,9 @@ Namespace DataModel.Wrappers
                     Dim valueIn As String = ""
                     If Me.GetObjectStr("MapAmoMethodIN", valueIn, i, 0) Then
                         If Me.GetObjectStr("MapAmoMethodGallemex", valueGallemex, i, 0) Then
-                            localMapAmoMtd.Add(valueIn, valueGallemex)
+                            localMapAmoMtd(valueIn) = valueGallemex
                         Else
-                            localMapAmoMtd.Add(valueIn, "")
+                            localMapAmoMtd(valueIn) = ""
                         End If
                     End If
                 Next
@@ -262,9 +261,9 @@ Namespace DataModel.Wrappers
                     Dim valueIn As String = ""
                     If Me.GetObjectStr("MapPayFrequIN", valueIn, i, 0) Then
                         If Me.GetObjectStr("MapPayFrequGallemex", valueGallemex, i, 0) Then
-                            localMapPayFre.Add(valueIn, valueGallemex)
+                            localMapPayFre(valueIn) = valueGallemex
                         Else
-                            localMapPayFre.Add(valueIn, "")
+                            localMapPayFre(valueIn) = ""
                         End If
                     End If
                 Next
@@ -280,9 +279,9 @@ Namespace DataModel.Wrappers
                         If Me.GetObjectStr("MapBankIRPD", valuePeriod, i, 0) Then
                             ' The bank interest rate value is kept as text here, while WriteToXML
                             ' reads the same cell as a number.
-                            localMapBankIR.Add(valueIn, valuePeriod)
+                            localMapBankIR(valueIn) = valuePeriod
                         Else
-                            localMapBankIR.Add(valueIn, "")
+                            localMapBankIR(valueIn) = ""
                         End If
                     End If
                 Next
@@ -297,9 +296,9 @@ Namespace DataModel.Wrappers
                     Dim valueIn As String = ""
                     If Me.GetObjectStr("MapSMEIRBasisIN", valueIn, i, 0) Then
                         If Me.GetObjectStr("MapSMEIRBasisGallemex", valueGallemex, i, 0) Then
-                            localMapIrBasis.Add(valueIn, valueGallemex)
+                            localMapIrBasis(valueIn) = valueGallemex
                         Else
-                            localMapIrBasis.Add(valueIn, "")
+                            localMapIrBasis(valueIn) = ""
                         End If
                     End If
                 Next
